@@ -1,0 +1,30 @@
+Imports GarnoLin.Module1
+
+Partial Public Class Konfig
+    Inherits System.Windows.Forms.Form
+
+    Private Sub cmd_exit_Click(sender As Object, e As EventArgs)
+        ' Exit only minimizes; the SizeChanged handler then hides the window from the taskbar.
+        Me.WindowState = FormWindowState.Minimized
+    End Sub
+    ''' <summary>
+    ''' Everytime the window size changes, this method is called.
+    ''' </summary>
+    Private Sub Konfig_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
+        If Me.WindowState = FormWindowState.Minimized Then
+            Me.ShowInTaskbar = False
+            Me.Hide()
+        End If
+    End Sub
+    Public Sub WiederherstellenToolStripMenuItem_Click(sender As Object, e As EventArgs)
+        Me.WindowState = FormWindowState.Normal
+        Me.ShowInTaskbar = True
+        Me.Visible = True
+        If gvDownload_cfsetups_active Then
+            ' Position is stored before the notice is shown, so it opens at this window.
+            XLocationStart = Me.Location.X
+            YLocationStart = Me.Location.Y
+            gvHinweis_Download_cfsetups.Show(Me)
+        End If
+    End Sub
+End Class
