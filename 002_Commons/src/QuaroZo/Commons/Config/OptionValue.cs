@@ -1,0 +1,9 @@
+namespace QuaroZo.Commons.Config
+{
+  public enum OptionValue
+  {
+    None,
+    Required,
+    Optional
+  }
+}
