@@ -7,9 +7,6 @@ Partial Public Class Konfig
 
     Private Delegate Function refreshGUIDel() As Object 'Delegate for progress bar usage 
 
-    Private bis As System.IO.Stream
-    Private fos As FileStream 'Needed for the data loading and writing to the file system.
-
 
     Private Sub TestDownloadWorker_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles TestDownloadWorker.DoWork
         timer = New Stopwatch()

@@ -30,49 +30,7 @@ Partial Public Class Konfig
         End If
 
         Startfenster.Close()
-        ' The Exists check below still guards the server write if the folder is missing.
-        Ordner_erstellen(Environ("PUBLIC") & "\QuaroZo\VelbeNix")
-        ' Server and port are saved only when a real server name was entered; the placeholder text
-        ' or an empty box leaves the stored values unchanged. The port is never written without
-        ' the server.
-        If Directory.Exists(String.Concat(Environ("PUBLIC"), "\QuaroZo\VelbeNix")) = True AndAlso (Postgreserver.Text <> "Bitte den Postgre-Server angeben" And Postgreserver.Text <> "") Then
-            Try
-                INI_Write("GLOBAL", "Postgreserver", Postgreserver.Text, String.Concat(Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini"))
-                INI_Write("GLOBAL", "PostgresPort", gvPostgresPort, String.Concat(Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini"))
-            Catch ex As Exception
-                ' The log is opened in append mode and closed right after each entry.
-                gvfs = File.AppendText(gvLogDateiname)
-                gvfs.WriteLine(Now & String.Concat("   Konfig_FormClosing: Datei '", Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini' konnte nicht beschrieben werden."))
-                gvfs.Close()
-            End Try
-        End If
-        ' If the label still holds only its prefix, only Praxisname is written, as "Unbekannt".
-        ' Location, timer, interval, logon start and support keys are then left as they were in
-        ' the file.
-        If Label_Praxis.Text = "für Praxis: " Then
-            Try
-                INI_Write("GLOBAL", "Praxisname", "Unbekannt", String.Concat(Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini"))
-            Catch ex As Exception
-                gvfs = File.AppendText(gvLogDateiname)
-                gvfs.WriteLine(Now & String.Concat("   Konfig_FormClosing: Datei '", Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini' konnte nicht beschrieben werden."))
-                gvfs.Close()
-            End Try
-        Else
-            ' All six keys share one Try, so a failing write skips the keys after it while the
-            ' keys before it stay written.
-            Try
-                INI_Write("GLOBAL", "Praxisname", gvPraxis, String.Concat(Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini"))
-                INI_Write("GLOBAL", "Praxisort", gvOrt, String.Concat(Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini"))
-                INI_Write("GLOBAL", "Automatisch", Chk_timer.CheckState, String.Concat(Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini"))
-                INI_Write("GLOBAL", "Dauer", txt_std_check.Text, String.Concat(Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini"))
-                INI_Write("GLOBAL", "StartLogon", chk_start_logon.CheckState, String.Concat(Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini"))
-                INI_Write("GLOBAL", "Support", gvSupport, String.Concat(Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini"))
-            Catch ex As Exception
-                gvfs = File.AppendText(gvLogDateiname)
-                gvfs.WriteLine(Now & String.Concat("   Konfig_FormClosing: Datei '", Environ("PUBLIC"), "\QuaroZo\VelbeNix\GarnoLin.ini' konnte nicht beschrieben werden."))
-                gvfs.Close()
-            End Try
-        End If
+        Einstellungen_speichern()
 
         ' Cleanup runs whether or not the settings writes succeeded.
         DownloadDateien_loeschen(30)
@@ -95,5 +53,55 @@ Partial Public Class Konfig
         gvfs.WriteLine(Now & "   Konfig_FormClosing: Programm beendet")
         gvfs.WriteLine("-------------------------------------------------------------------------------")
         gvfs.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Writes the settings to GarnoLin.ini, the file that Konfig_Load and Check_Postgres read;
+    ''' on closing and from cmd_save_settings.
+    ''' </summary>
+    Private Sub Einstellungen_speichern()
+        ' The Exists check below still guards the server write if the folder is missing.
+        Ordner_erstellen(Environ("PUBLIC") & "\QuaroZo\CfDownloadManager")
+        ' Server and port are saved only when a real server name was entered; the placeholder text
+        ' or an empty box leaves the stored values unchanged. The port is never written without
+        ' the server.
+        If Directory.Exists(String.Concat(Environ("PUBLIC"), "\QuaroZo\CfDownloadManager")) = True AndAlso (Postgreserver.Text <> "Bitte den Postgre-Server angeben" And Postgreserver.Text <> "") Then
+            Try
+                INI_Write("GLOBAL", "Postgreserver", Postgreserver.Text, String.Concat(Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini"))
+                INI_Write("GLOBAL", "PostgresPort", gvPostgresPort, String.Concat(Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini"))
+            Catch ex As Exception
+                ' The log is opened in append mode and closed right after each entry.
+                gvfs = File.AppendText(gvLogDateiname)
+                gvfs.WriteLine(Now & String.Concat("   Einstellungen_speichern: Datei '", Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini' konnte nicht beschrieben werden."))
+                gvfs.Close()
+            End Try
+        End If
+        ' If the label still holds only its prefix, only Praxisname is written, as "Unbekannt".
+        ' Location, timer, interval, logon start and support keys are then left as they were in
+        ' the file.
+        If Label_Praxis.Text = "für Praxis: " Then
+            Try
+                INI_Write("GLOBAL", "Praxisname", "Unbekannt", String.Concat(Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini"))
+            Catch ex As Exception
+                gvfs = File.AppendText(gvLogDateiname)
+                gvfs.WriteLine(Now & String.Concat("   Einstellungen_speichern: Datei '", Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini' konnte nicht beschrieben werden."))
+                gvfs.Close()
+            End Try
+        Else
+            ' All six keys share one Try, so a failing write skips the keys after it while the
+            ' keys before it stay written.
+            Try
+                INI_Write("GLOBAL", "Praxisname", gvPraxis, String.Concat(Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini"))
+                INI_Write("GLOBAL", "Praxisort", gvOrt, String.Concat(Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini"))
+                INI_Write("GLOBAL", "Automatisch", Chk_timer.CheckState, String.Concat(Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini"))
+                INI_Write("GLOBAL", "Dauer", txt_std_check.Text, String.Concat(Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini"))
+                INI_Write("GLOBAL", "StartLogon", chk_start_logon.CheckState, String.Concat(Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini"))
+                INI_Write("GLOBAL", "Support", gvSupport, String.Concat(Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini"))
+            Catch ex As Exception
+                gvfs = File.AppendText(gvLogDateiname)
+                gvfs.WriteLine(Now & String.Concat("   Einstellungen_speichern: Datei '", Environ("PUBLIC"), "\QuaroZo\CfDownloadManager\GarnoLin.ini' konnte nicht beschrieben werden."))
+                gvfs.Close()
+            End Try
+        End If
     End Sub
 End Class

@@ -3,7 +3,7 @@ Imports GarnoLin.Module1
 Partial Public Class Konfig
     Inherits System.Windows.Forms.Form
 
-    Private Sub cmd_exit_Click(sender As Object, e As EventArgs)
+    Private Sub cmd_exit_Click(sender As Object, e As EventArgs) Handles cmd_exit.Click
         ' Exit only minimizes; the SizeChanged handler then hides the window from the taskbar.
         Me.WindowState = FormWindowState.Minimized
     End Sub
@@ -16,7 +16,7 @@ Partial Public Class Konfig
             Me.Hide()
         End If
     End Sub
-    Public Sub WiederherstellenToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Public Sub WiederherstellenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles WiederherstellenToolStripMenuItem.Click
         Me.WindowState = FormWindowState.Normal
         Me.ShowInTaskbar = True
         Me.Visible = True

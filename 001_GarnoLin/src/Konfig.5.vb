@@ -7,25 +7,7 @@ Imports Windows7.DesktopIntegration.WindowsForms
 Partial Public Class Konfig
     Inherits System.Windows.Forms.Form
 
-    ' Store how many bytes to download in total
-    Dim totBytes As Long
-
-    ' Store how many bytes already downloaded
-    Dim curBytes As Long
-
-    ' Store how many bytes is read each time, with local variable
-    Dim readBytes As Long
-
-    ' Now declare some variables to process response
-    Dim bis_cfsetups As Stream
-    ''' <summary>
-    ''' These fields are shared with the cancel handler, which closes them from the UI thread.
-    ''' </summary>
-    Dim fos_cfsetups As FileStream
-    Dim request As HttpWebRequest
-    Dim response As HttpWebResponse
-
-    Private Sub Postgreserver_Click(sender As Object, e As EventArgs)
+    Private Sub Postgreserver_Click(sender As Object, e As EventArgs) Handles Postgreserver.Click
         ' Clears the placeholder text on click, but only while the placeholder is still shown.
         If Postgreserver.Text = "Bitte den Postgre-Server angeben" Then
             Postgreserver.Text = ""
@@ -266,7 +248,7 @@ Partial Public Class Konfig
     End Sub
 
 
-    Public Sub cmd_cancel_dl_Click(sender As Object, e As EventArgs)
+    Public Sub cmd_cancel_dl_Click(sender As Object, e As EventArgs) Handles ToolStrip_btn_cancel.Click
         Dim MsgX As String
         MsgX = MessageBox.Show("Soll das Herunterladen abgebrochen werden?", "Abbruch?", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         If MsgX = DialogResult.Yes Then
@@ -410,7 +392,7 @@ Partial Public Class Konfig
     ''' <summary>
     ''' Each tick of the auto-check timer runs a normal update check.
     ''' </summary>
-    Private Sub Timer1_Tick(sender As Object, e As EventArgs)
+    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer_auto_check.Tick
         cmd_check_Click_1(sender, e)
     End Sub
 
@@ -418,7 +400,7 @@ Partial Public Class Konfig
     ''' Ticking the box arms both timers from the hours field; unticking it stops both and hides the
     ''' countdown.
     ''' </summary>
-    Private Sub Chk_timer_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub Chk_timer_CheckedChanged(sender As Object, e As EventArgs) Handles Chk_timer.CheckedChanged
         If Chk_timer.Checked = True Then
             'Timer für autom. Download aktivieren
             Timer_auto_check.Enabled = True

@@ -21,17 +21,85 @@ Partial Public Class Konfig
         Panel_other_downloads.BringToFront()
     End Sub
 
-    Private Sub BeendenToolStripMenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btn_collapse_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_collapse1.Click
+        Panel1.Visible = False
+        btn_expand1.Visible = True
+        btn_collapse1.Visible = False
+
+        Panel_other_downloads.BackColor = Color.Gainsboro
+    End Sub
+
+    ''' <summary>
+    ''' Shows the settings panel, as btn_expand_Click1 shows the details panel.
+    ''' </summary>
+    Public Sub btn_expand_Click2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_expand2.Click
+        Panel_settings.Visible = True
+        btn_expand2.Visible = False
+        btn_collapse2.Visible = True
+
+        Panel3.BackColor = Color.Gray
+        Panel_bottom.BringToFront()
+        Panel_settings.BringToFront()
+        Panel3.BringToFront()
+        Panel1.BringToFront()
+        Panel_other_downloads.BringToFront()
+    End Sub
+
+    Public Sub btn_collapse_Click2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_collapse2.Click
+        Panel_settings.Visible = False
+        btn_expand2.Visible = True
+        btn_collapse2.Visible = False
+
+        Panel3.BackColor = Color.Gainsboro
+    End Sub
+
+    Private Sub chk_start_logon_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_start_logon.CheckedChanged
+        ' Der Autostart läuft über die Aufgabenplanung.
+        If chk_start_logon.Checked = True Then
+            Create_Task()
+        Else
+            Delete_Task()
+        End If
+        gvfs = File.AppendText(gvLogDateiname)
+        gvfs.WriteLine(Now & "   chk_start_logon: Start bei Anmeldung = " & chk_start_logon.Checked)
+        gvfs.Close()
+    End Sub
+
+    Private Sub cmd_save_settings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_save_settings.Click
+        Einstellungen_speichern()
+        Lbl_save_messge.Text = "Einstellungen wurden gespeichert"
+        Lbl_save_messge.Visible = True
+        Timer_show_save_success.Enabled = True
+    End Sub
+
+    Private Sub Timer_show_save_success_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer_show_save_success.Tick
+        Timer_show_save_success.Enabled = False
+        Lbl_save_messge.Visible = False
+    End Sub
+
+    ''' <summary>
+    ''' Counts the seconds to the next automatic check down, once a second.
+    ''' </summary>
+    Private Sub Timer_next_check_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer_next_check.Tick
+        If gvNextCheckIn > 0 Then gvNextCheckIn -= 1
+        lbl_next_check.Text = "Nächster autom. Check in: " & TimeSpan.FromSeconds(gvNextCheckIn).ToString("hh\:mm\:ss")
+    End Sub
+
+    Private Sub JetztPrüfenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles JetztPrüfenToolStripMenuItem.Click
+        cmd_check_Click_1(sender, e)
+    End Sub
+
+    Private Sub BeendenToolStripMenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BeendenToolStripMenuItem2.Click
         Me.Close()
     End Sub
 
-    Private Sub LOGDateiAnzeigenToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub LOGDateiAnzeigenToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LOGDateiAnzeigenToolStripMenuItem1.Click
         ' Opens the log with the program Windows associates with its file type.
         Process.Start(gvLogDateiname)
 
     End Sub
 
-    Private Sub HilfeAnzeigenPDFDateiToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub HilfeAnzeigenPDFDateiToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HilfeAnzeigenPDFDateiToolStripMenuItem.Click
 
         Try
             Dim path2 As String = Environ("APPDATA") & "\SumatraPDF"
@@ -60,17 +128,17 @@ Partial Public Class Konfig
 
     End Sub
 
-    Private Sub VersionshistorieToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub VersionshistorieToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles VersionshistorieToolStripMenuItem1.Click
         Process.Start(Application.StartupPath & "\Changelog.txt")
     End Sub
 
-    Private Sub InfoÜberDasProgrammToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub InfoÜberDasProgrammToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles InfoÜberDasProgrammToolStripMenuItem1.Click
         Dim InfoFormIns As New About
         ' ShowDialog blocks this form until the about box is closed.
         InfoFormIns.ShowDialog()
     End Sub
 
-    Private Sub BeendenToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub BeendenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles BeendenToolStripMenuItem.Click
         Me.Close()
     End Sub
 

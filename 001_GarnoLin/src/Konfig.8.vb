@@ -10,10 +10,6 @@ Imports Windows7.DesktopIntegration.WindowsForms
 Partial Public Class Konfig
     Inherits Form
 
-    Dim speed As Double
-    Dim des As String
-    Dim buffer As Byte()
-
     Public Sub doWork_cfsetups(sender As Object, e As DoWorkEventArgs) Handles worker_cfsetups.DoWork
         timer = New Stopwatch()
 

@@ -7,8 +7,6 @@ Imports Windows7.DesktopIntegration
 Partial Public Class Konfig
     Inherits System.Windows.Forms.Form
 
-    Private url As String      'String für URL
-
 
     Private Sub worker_cfsetups_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.EventArgs) Handles worker_cfsetups.RunWorkerCompleted
 

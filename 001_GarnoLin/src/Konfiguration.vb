@@ -9,7 +9,7 @@ Partial Public Class Konfig
 
 #End Region
 
-    Private Sub txt_std_check_LostFocus(sender As Object, e As EventArgs)
+    Private Sub txt_std_check_LostFocus(sender As Object, e As EventArgs) Handles txt_std_check.LostFocus
         Dim gvtxt_akt_check_min As Integer = 3
         Dim gvtxt_akt_check_max As Integer = 10
 
@@ -35,7 +35,7 @@ Partial Public Class Konfig
 
     End Sub
 
-    Private Sub txt_std_check_MouseHover(sender As Object, e As EventArgs)
+    Private Sub txt_std_check_MouseHover(sender As Object, e As EventArgs) Handles txt_std_check.MouseHover
         'showing ToolTip
         Dim tooltip As New ToolTip()
 

@@ -14,7 +14,7 @@ Partial Module Module1
 
     Function LOGs_loeschen(Dauer As Integer)
 
-        Dim Pfad As String = Environ("PUBLIC") + "\" + "QuaroZo\Log\VelbeNix"
+        Dim Pfad As String = Environ("PUBLIC") + "\" + "QuaroZo\Log\CfDownloadManager"
         If Pfad.EndsWith("\") And Pfad.Length > 3 Then Pfad = Pfad.Substring(0, Pfad.Length - 1)
 
         Dim objDirInfo As New System.IO.DirectoryInfo(Pfad), objFileInfo As System.IO.FileInfo
@@ -318,10 +318,10 @@ DVManagerSuche:
                 gvfs.WriteLine(Now & "   Check_Postgres: Versuche aus GarnoLin.ini auszulesen...")
                 gvfs.Close()
 
-                If System.IO.File.Exists(Environ("PUBLIC") & "\QuaroZo\VelbeNix\GarnoLin.ini") Then
+                If System.IO.File.Exists(Environ("PUBLIC") & "\QuaroZo\CfDownloadManager\GarnoLin.ini") Then
                     Try
-                        Konfig.Postgreserver.Text = INI_Read("GLOBAL", "Postgreserver", Environ("PUBLIC") & "\QuaroZo\VelbeNix\GarnoLin.ini")
-                        gvPostgresPort = INI_Read("GLOBAL", "PostgresPort", Environ("PUBLIC") & "\QuaroZo\VelbeNix\GarnoLin.ini")
+                        Konfig.Postgreserver.Text = INI_Read("GLOBAL", "Postgreserver", Environ("PUBLIC") & "\QuaroZo\CfDownloadManager\GarnoLin.ini")
+                        gvPostgresPort = INI_Read("GLOBAL", "PostgresPort", Environ("PUBLIC") & "\QuaroZo\CfDownloadManager\GarnoLin.ini")
                         gvfs = File.AppendText(gvLogDateiname)
                         gvfs.WriteLine(Now & "   Check_Postgres: Postgres-Server aus GarnoLin.ini ermittelt = " & Konfig.Postgreserver.Text)
                         gvfs.WriteLine(Now & "   Check_Postgres: Postgres-Server aus GarnoLin.ini ermittelt = " & gvPostgresPort)
@@ -381,7 +381,7 @@ Verbindungstest:
         Dim Ds = New DataSet
         Dim Da As Data.Common.DbDataAdapter
         Try
-            ct = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=CF;Database=postgres;password=<CF_PASSWORD>;Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+            ct = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=CF;Database=postgres;password=<CF_PASSWORD>;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
             Cmd_verbindung.ConnectionString = ct
             Cmd_verbindung.Open()
 
@@ -405,7 +405,7 @@ Verbindungstest:
             gvfs.Close()
 
             Try
-                ct = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=CF2012;Database=postgres;password=<CF2012_PASSWORD>;Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                ct = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=CF2012;Database=postgres;password=<CF2012_PASSWORD>;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 Cmd_verbindung.ConnectionString = ct
                 Cmd_verbindung.Open()
 
@@ -435,6 +435,83 @@ Verbindungstest:
         End Try
 
 
+    End Function
+
+    ''' <summary>
+    ''' Lokaler Pfad einer Freigabe dieses PCs (\\PC\Freigabe\Rest), aus den Freigaben in der
+    ''' Registry. Setzt gvLocalPath, oder gvErrorGetLocalPath, wenn die Freigabe unbekannt ist.
+    ''' </summary>
+    Function GetLocalPathFromUNC(ByVal UNCPath As String)
+        gvErrorGetLocalPath = True
+        gvLocalPath = ""
+        Dim teile() As String = Split(Mid(UNCPath, 3), "\")
+        If teile.Length < 2 Then Exit Function
+        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\LanmanServer\Shares", False)
+        If key Is Nothing Then Exit Function
+        Dim werte() As String = TryCast(key.GetValue(teile(1)), String())
+        key.Close()
+        If werte Is Nothing Then Exit Function
+        For Each wert As String In werte
+            If wert.StartsWith("Path=", StringComparison.OrdinalIgnoreCase) Then
+                gvLocalPath = wert.Substring(5).TrimEnd("\"c)
+                For i As Integer = 2 To teile.Length - 1
+                    gvLocalPath &= "\" & teile(i)
+                Next
+                gvErrorGetLocalPath = False
+            End If
+        Next
+    End Function
+
+    ''' <summary>
+    ''' Setzt gvPathDVmanager so, wie Check_DV es liest: "migriert", wenn CfAppCfg.ini die
+    ''' DV-Einstellungen enthält, sonst der Pfad der gefundenen DVManager.ini, sonst "".
+    ''' </summary>
+    Function GetPathDVmanager()
+        If gvPathCfAppCfg <> "" AndAlso INI_Read("Standard.DV", "Server", gvPathCfAppCfg) <> "?" _
+                AndAlso INI_Read("Standard.DV", "Server", gvPathCfAppCfg) <> "" Then
+            gvPathDVmanager = "migriert"
+        ElseIf File.Exists(gvCFAppRoot & "\dentvis\DVManager.ini") Then
+            gvPathDVmanager = gvCFAppRoot & "\dentvis\DVManager.ini"
+        ElseIf File.Exists(gvCFServerroot & "\dentvis\DVManager.ini") Then
+            gvPathDVmanager = gvCFServerroot & "\dentvis\DVManager.ini"
+        Else
+            gvPathDVmanager = ""
+        End If
+    End Function
+
+    ''' <summary>
+    ''' Servername, IP-Adresse und Forum-Ordner aus gvCFServerroot, für den Hinweis am Client.
+    ''' </summary>
+    Function GetServerAndForumFolder()
+        If Mid(gvCFServerroot, 1, 2) = "\\" Then
+            gvServername = Split(Mid(gvCFServerroot, 3), "\")(0)
+        Else
+            gvServername = Environ("COMPUTERNAME")
+        End If
+        gvForumFolder = gvCFServerroot
+        Try
+            gvServerIPAdress = ""
+            For Each adresse As IPAddress In Dns.GetHostAddresses(gvServername)
+                If adresse.AddressFamily = Sockets.AddressFamily.InterNetwork Then
+                    gvServerIPAdress = adresse.ToString
+                    Exit For
+                End If
+            Next
+        Catch ex As Exception
+            gvServerIPAdress = "nicht ermittelbar"
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Entfernt den Schreibschutz der Datei; True, wenn das gelingt.
+    ''' </summary>
+    Function RemoveWriteProtection(ByVal Pfad As String) As Boolean
+        Try
+            File.SetAttributes(Pfad, File.GetAttributes(Pfad) And Not FileAttributes.ReadOnly)
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
 End Module

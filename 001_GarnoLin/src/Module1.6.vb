@@ -189,7 +189,7 @@ Partial Module Module1
 
                 ' Pooling is off, so each Close really ends the session and every step opens a
                 ' fresh connection with the same settings.
-                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvExpressDB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvExpressDB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 conn.ConnectionString = constr
                 conn.Open()
                 com.Connection = conn
@@ -228,7 +228,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Versuche, die Tabelle 'customer' anzulegen")
                 gvfs.Close()
 
-                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvExpressDB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvExpressDB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 conn.ConnectionString = constr
                 conn.Open()
                 com.Connection = conn
@@ -289,7 +289,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Versuche, das Schema '" & gvDVDB & ".praxisident' anzulegen")
                 gvfs.Close()
 
-                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvDVDB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvDVDB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 conn.ConnectionString = constr
                 conn.Open()
                 com.Connection = conn
@@ -322,7 +322,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Versuche, die Tabelle 'customer' anzulegen")
                 gvfs.Close()
 
-                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvDVDB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvDVDB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 conn.ConnectionString = constr
                 conn.Open()
                 com.Connection = conn
@@ -375,7 +375,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Versuche, das Schema '" & gvEADB & ".praxisident' anzulegen")
                 gvfs.Close()
 
-                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvEADB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvEADB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 conn.ConnectionString = constr
                 conn.Open()
                 com.Connection = conn
@@ -401,7 +401,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Versuche, die Tabelle 'customer' anzulegen")
                 gvfs.Close()
 
-                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvEADB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                constr = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvEADB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 conn.ConnectionString = constr
                 conn.Open()
                 com.Connection = conn

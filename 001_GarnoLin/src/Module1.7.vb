@@ -58,7 +58,7 @@ Partial Module Module1
 
                 ' Pooling=false makes Close end the physical connection. Timeout=15 caps the
                 ' connect wait at 15 seconds. The same cn is reused for every database.
-                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvExpressDB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvExpressDB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 cn.ConnectionString = connstring
                 cn.Open()  'öffnet DB-Connection
                 'erzeuge SQL-Kommando
@@ -121,7 +121,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   " & "Delete_cf_praxisident: Versuche, das Schema '" & gvDVDB & ".praxisident' löschen, da QuaroZo Lizenz")
                 gvfs.Close()
 
-                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvDVDB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvDVDB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 cn.ConnectionString = connstring
                 cn.Open()  'öffnet DB-Connection
                 'erzeuge SQL-Kommando
@@ -174,7 +174,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   " & "Delete_cf_praxisident: Versuche, das Schema '" & gvEADB & ".praxisident' löschen, da QuaroZo Lizenz")
                 gvfs.Close()
 
-                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvEADB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvEADB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 cn.ConnectionString = connstring
                 cn.Open()  'öffnet DB-Connection
                 'erzeuge SQL-Kommando
@@ -237,7 +237,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   " & "Update_cf_praxisident: Versuche, die richtige Praxis-ID aus der MySQL-DB in die Express-DB zu schreiben")
                 gvfs.Close()
 
-                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvExpressDB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvExpressDB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 cn.ConnectionString = connstring
                 cn.Open()  'öffnet DB-Connection
                 'erzeuge SQL-Kommando
@@ -294,7 +294,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   " & "Update_cf_praxisident: Versuche, die richtige Praxis-ID aus der MySQL-DB in die DV-DB zu schreiben")
                 gvfs.Close()
 
-                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvDVDB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvDVDB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 cn.ConnectionString = connstring
                 cn.Open()  'öffnet DB-Connection
                 'erzeuge SQL-Kommando
@@ -342,7 +342,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   " & "Update_cf_praxisident: Versuche, die richtige Praxis-ID aus der MySQL-DB in die EA-DB zu schreiben")
                 gvfs.Close()
 
-                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvEADB & ";password=" & gvPostgresPwd & ";Protocol=3;SSL=false;Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UNICODE;Timeout=15;SslMode=Disable"
+                connstring = "Server=" & Konfig.Postgreserver.Text & ";Port=" & gvPostgresPort & ";Userid=" & gvPostgresUser & ";Database=" & gvEADB & ";password=" & gvPostgresPwd & ";Pooling=false;MinPoolSize=1;MaxPoolSize=20;Encoding=UTF8;Timeout=15;SslMode=Disable"
                 cn.ConnectionString = connstring
                 cn.Open()  'öffnet DB-Connection
                 'erzeuge SQL-Kommando

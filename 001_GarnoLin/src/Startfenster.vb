@@ -1,0 +1,3 @@
+Public Class Startfenster
+
+End Class
