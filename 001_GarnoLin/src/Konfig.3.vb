@@ -433,7 +433,9 @@ Partial Public Class Konfig
             If Command() = "" Then
                 btn_collapse_Click2(sender, Nothing)
             Else
-                Me.WindowState = FormWindowState.Minimized
+                ' Minimised once the window is shown: Mono cannot show a window that starts
+                ' minimised.
+                Me.BeginInvoke(Sub() Me.WindowState = FormWindowState.Minimized)
             End If
         End If
 

@@ -12,8 +12,11 @@ Partial Public Class Konfig
     ''' </summary>
     Private Sub Konfig_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
         If Me.WindowState = FormWindowState.Minimized Then
-            Me.ShowInTaskbar = False
+            ' Hidden, the window is in no taskbar. ShowInTaskbar is left alone: Mono builds the
+            ' window anew when it changes and raises Load again, and it would show the hidden
+            ' window minimized again on Restore, so the state goes back to Normal.
             Me.Hide()
+            Me.WindowState = FormWindowState.Normal
         End If
     End Sub
     Public Sub WiederherstellenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles WiederherstellenToolStripMenuItem.Click
