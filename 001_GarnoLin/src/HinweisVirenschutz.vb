@@ -9,11 +9,11 @@ Public Class HinweisVirenschutz
 
     Private Sub btn_info_Click(sender As System.Object, e As System.EventArgs) Handles btn_info.Click
         Dim pro As New ProcessStartInfo
-        pro.FileName = """" & System.Windows.Forms.Application.StartupPath & "\SumatraPDF.exe" & """"
+        pro.FileName = System.Windows.Forms.Application.StartupPath & "\SumatraPDF.exe"
         pro.Arguments = """" & System.Windows.Forms.Application.StartupPath & "\" & "Deaktivierung_Virenschutz.pdf" & """"
         pro.WindowStyle = ProcessWindowStyle.Normal
-        ' Blocks until the viewer exits, so this dialog stays unresponsive meanwhile. The paths
-        ' are quoted so spaces in them survive.
+        ' Blocks until the viewer exits, so this dialog stays unresponsive meanwhile. The
+        ' document path is quoted so spaces in it survive.
         Process.Start(pro).WaitForExit()
     End Sub
 

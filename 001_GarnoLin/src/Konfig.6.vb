@@ -86,7 +86,7 @@ Partial Public Class Konfig
         End Try
 
         Dim p As New System.Diagnostics.ProcessStartInfo()
-        p.FileName = """" & Application.StartupPath & "\SumatraPDF.exe" & """"
+        p.FileName = Application.StartupPath & "\SumatraPDF.exe"
         If gvDo_Selfupdate = False And gvDownload_canceled = False And gvDownloadErrorCounter = 0 Then
             Dim werwolf As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
             werwolf = My.Computer.FileSystem.GetFiles(gvDL_Verz, FileIO.SearchOption.SearchAllSubDirectories, "*Anschreiben*.pdf")

@@ -120,8 +120,8 @@ Partial Public Class Konfig
         End Try
 
         Dim Pdffileopen As New ProcessStartInfo
-        ' The quotes keep a path with spaces as one file name.
-        Pdffileopen.FileName = Chr(34) & Application.StartupPath & "\" & "SumatraPDF.exe" & Chr(34)
+        ' FileName is taken as one file name, spaces included; it needs no quotes.
+        Pdffileopen.FileName = Application.StartupPath & "\" & "SumatraPDF.exe"
         ' Quotes keep a startup path that contains spaces as one argument.
         Pdffileopen.Arguments = Chr(34) & Application.StartupPath & "\" & "Hilfe.pdf" & Chr(34)
         Process.Start(Pdffileopen)
@@ -161,7 +161,7 @@ Partial Public Class Konfig
         End Try
 
         Dim Pdffileopen As New ProcessStartInfo
-        Pdffileopen.FileName = Chr(34) & Application.StartupPath & "\" & "SumatraPDF.exe" & Chr(34)
+        Pdffileopen.FileName = Application.StartupPath & "\" & "SumatraPDF.exe"
         ' No arguments are passed, so the viewer starts without a document.
         Process.Start(Pdffileopen)
 
