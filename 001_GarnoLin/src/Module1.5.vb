@@ -424,7 +424,7 @@ Verbindungstest:
                 Return (True)
             Catch ex2 As Exception
                 gvfs = File.AppendText(gvLogDateiname)
-                gvfs.WriteLine(Now & "   Check_Postgres_User: Verbindung zur Postgres-DB ist fehlgeschlagen! Grund: " & ex.Message)
+                gvfs.WriteLine(Now & "   Check_Postgres_User: Verbindung zur Postgres-DB ist fehlgeschlagen! Grund: " & ex2.Message)
                 gvfs.Close()
                 Konfig.lbl_fehler_check.Visible = True
                 Konfig.lbl_fehler_check.Text = "Fehler: Verbindungsfehler zu Postgres"
