@@ -7,10 +7,10 @@ set -euo pipefail
 cd "$(dirname "$0")"
 home="${GARNOLIN_HOME:-$HOME/.garnolin}"
 [ -f 001_GarnoLin/src/bin/Debug/net48/GarnoLin.exe ] || dotnet build 001_GarnoLin/src/GarnoLin.vbproj
-mkdir -p "$home"/{public,appdata,temp,windir}
+mkdir -p "$home"/{public,appdata,temp,windir/system32}
 export PUBLIC="$home/public" APPDATA="$home/appdata" TEMP="$home/temp" windir="$home/windir" \
        ComSpec=cmd.exe COMPUTERNAME="$(hostname)" MONO_IOMAP=all MONO_REGISTRY_PATH="$home/registry" \
-       TASKSCHEDULER_FILE="$home/tasks.txt"
+       TASKSCHEDULER_FILE="$home/tasks.txt" PATH="$PWD/stubs/cmd/path:$PATH"
 if [ "${1:-}" = "--sample" ]; then shift; bash 001_GarnoLin/sample/install.sh "$home"; fi
 # The program folder: the program removes libraries from it at start and loads them from itself.
 rm -rf "$home/app" && cp -r 001_GarnoLin/src/bin/Debug/net48 "$home/app" && cd "$home/app"

@@ -4,5 +4,5 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build QuaroZo.sln
-export MONO_IOMAP=all MONO_REGISTRY_PATH="${TMPDIR:-/tmp}/QuaroZoRegistry"
+export MONO_IOMAP=all MONO_REGISTRY_PATH="${TMPDIR:-/tmp}/QuaroZoRegistry" PATH="$PWD/stubs/cmd/path:$PATH"
 xvfb-run -a sh -c 'openbox >/dev/null 2>&1 & dotnet test --no-build QuaroZo.sln'

@@ -21,6 +21,7 @@ Public NotInheritable Class Praxis
             Directory.CreateDirectory(Path.Combine(Root, name.ToLower()))
             Environment.SetEnvironmentVariable(name, Path.Combine(Root, name.ToLower()))
         Next
+        Directory.CreateDirectory(Path.Combine(Root, "windir", "system32"))
         Environment.SetEnvironmentVariable("ComSpec", "cmd.exe")
         Environment.SetEnvironmentVariable("COMPUTERNAME", Environment.MachineName)
         Environment.SetEnvironmentVariable("TASKSCHEDULER_FILE", Path.Combine(Root, "tasks.txt"))
