@@ -301,8 +301,8 @@ Partial Public Class Konfig
                 timer.Stop()
                 'close everything
                 Try
-                    fos_cfsetups.Close()
-                    bis_cfsetups.Close()
+                    fos.Close()
+                    bis.Close()
                 Catch
                 End Try
                 Try
