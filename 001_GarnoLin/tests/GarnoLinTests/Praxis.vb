@@ -22,6 +22,8 @@ Public NotInheritable Class Praxis
             Environment.SetEnvironmentVariable(name, Path.Combine(Root, name.ToLower()))
         Next
         Directory.CreateDirectory(Path.Combine(Root, "windir", "system32"))
+        ' Unter Windows derselbe Name wie TEMP; Splitten liest ihn so.
+        Environment.SetEnvironmentVariable("Temp", Path.Combine(Root, "temp"))
         Environment.SetEnvironmentVariable("ComSpec", "cmd.exe")
         Environment.SetEnvironmentVariable("COMPUTERNAME", Environment.MachineName)
         Environment.SetEnvironmentVariable("TASKSCHEDULER_FILE", Path.Combine(Root, "tasks.txt"))
@@ -110,6 +112,12 @@ Public NotInheritable Class Praxis
                     Dim t As New Thread(Sub()
                                             fenster = New Control()
                                             fenster.CreateControl()
+                                            ' Mono stellt Post (etwa das Ende eines BackgroundWorker) sonst über ein Fenster
+                                            ' zu, das dem Thread gehört, der das erste Steuerelement baute: oft ein Testthread
+                                            ' ohne Nachrichtenschleife (Mono legt Module1 samt Formularen schon beim
+                                            ' Übersetzen einer Testmethode an). Hier geht Post an diesen Thread.
+                                            WindowsFormsSynchronizationContext.AutoInstall = False
+                                            SynchronizationContext.SetSynchronizationContext(New Zustellung())
                                             bereit.Set()
                                             Application.Run()
                                         End Sub)
@@ -122,4 +130,21 @@ Public NotInheritable Class Praxis
             End SyncLock
         End Get
     End Property
+
+    ''' <summary>Stellt Post und Send über das Fenster des UI-Threads zu.</summary>
+    Private NotInheritable Class Zustellung
+        Inherits SynchronizationContext
+
+        Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
+            fenster.BeginInvoke(d, state)
+        End Sub
+
+        Public Overrides Sub Send(d As SendOrPostCallback, state As Object)
+            fenster.Invoke(d, state)
+        End Sub
+
+        Public Overrides Function CreateCopy() As SynchronizationContext
+            Return Me
+        End Function
+    End Class
 End Class
