@@ -344,7 +344,7 @@ Partial Module Module1
             End If
 
             If Spalte_dl_mgr_download_aktiv <> -1 Then
-                Dim dls As String = RowArr(Spalte_dl_mgr_download_aktiv)
+                gvsql_dlmgr_dl_aktiv = RowArr(Spalte_dl_mgr_download_aktiv)
             End If
 
             ' SWS
