@@ -128,8 +128,9 @@ Partial Public Class Konfig
         End If
         LinksDerUpdatesAnzeigenToolStripMenuItem.Enabled = gvDT_Downloads.Select("Link <> ''").Length > 0
 
-        INI_Write("GLOBAL", "LastCheck", Format(Now, "dd.MM.yyyy HH:mm"), IniDatei)
-        Label_last_Check.Text = "Letzter Check: " & Format(Now, "dd.MM.yyyy HH:mm")
+        Dim LastCheck As String = Format(Now, "dd.MM.yyyy HH:mm")
+        INI_Write("GLOBAL", "LastCheck", LastCheck, IniDatei)
+        Label_last_Check.Text = "Letzter Check: " & LastCheck
         gvfs = File.AppendText(gvLogDateiname)
         gvfs.WriteLine(Now & "   cmd_check_Click_1: Ende Prüfung auf Updates, Updates verfügbar = " & Updates_vorhanden)
         gvfs.Close()
@@ -156,41 +157,42 @@ Partial Public Class Konfig
     ''' Wartungsvertrag hat; sonst steht der Grund in lbl_fehler_check.
     ''' </summary>
     Public Function Versionen_anzeigen() As Boolean
-        Dim Gruende As String = ""
+        Dim OhneVertrag As String = "", NichtFreigegeben As String = ""
         Versionen_anzeigen = False
         gvZähler_found_inst_files = 0
         For i = 0 To DGV_Installed.Rows.Count - 1
             Select Case DGV_Installed.Item("Programmname", i).Value
                 Case " dental/ortho Express"
-                    gvEXUpdateAvailable = Zeile_prüfen(i, gvsql_ex_version, gvEXVersion, gvsql_ex_dl_aktiv, "EX", "Express", Gruende)
+                    gvEXUpdateAvailable = Zeile_prüfen(i, gvsql_ex_version, gvEXVersion, gvsql_ex_dl_aktiv, "EX", "Express", OhneVertrag, NichtFreigegeben)
                     Versionen_anzeigen = Versionen_anzeigen Or gvEXUpdateAvailable
                 Case " dental Vision"
-                    gvDVUpdateAvailable = Zeile_prüfen(i, gvsql_dv_version, gvDVVersion, gvsql_dv_dl_aktiv, "DV", "Dentvis", Gruende)
+                    gvDVUpdateAvailable = Zeile_prüfen(i, gvsql_dv_version, gvDVVersion, gvsql_dv_dl_aktiv, "DV", "Dentvis", OhneVertrag, NichtFreigegeben)
                     Versionen_anzeigen = Versionen_anzeigen Or gvDVUpdateAvailable
                 Case " eArchiv"
-                    gvEAUpdateAvailable = Zeile_prüfen(i, gvsql_ea_version, gvEAVersion, gvsql_ea_dl_aktiv, "EA", "eArchiv", Gruende)
+                    gvEAUpdateAvailable = Zeile_prüfen(i, gvsql_ea_version, gvEAVersion, gvsql_ea_dl_aktiv, "EA", "eArchiv", OhneVertrag, NichtFreigegeben)
                     Versionen_anzeigen = Versionen_anzeigen Or gvEAUpdateAvailable
                 Case " express Timer"
-                    gvETUpdateAvailable = Zeile_prüfen(i, gvsql_et_version, gvETVersion, gvsql_et_dl_aktiv, "ET", "Timer", Gruende)
+                    gvETUpdateAvailable = Zeile_prüfen(i, gvsql_et_version, gvETVersion, gvsql_et_dl_aktiv, "ET", "Timer", OhneVertrag, NichtFreigegeben)
                     Versionen_anzeigen = Versionen_anzeigen Or gvETUpdateAvailable
                 Case " express Organizer"
-                    gvEOUpdateAvailable = Zeile_prüfen(i, gvsql_eo_version, gvEOVersion, gvsql_eo_dl_aktiv, "EO", "Organizer", Gruende)
+                    gvEOUpdateAvailable = Zeile_prüfen(i, gvsql_eo_version, gvEOVersion, gvsql_eo_dl_aktiv, "EO", "Organizer", OhneVertrag, NichtFreigegeben)
                     Versionen_anzeigen = Versionen_anzeigen Or gvEOUpdateAvailable
             End Select
         Next
         DGV_Installed.Columns("install").Visible = gvZähler_found_inst_files > 0
-        If Gruende <> "" Then
-            lbl_fehler_check.Text = "Fehler: Download nicht möglich - " & Mid(Gruende, 3)
+        If OhneVertrag & NichtFreigegeben <> "" Then
+            lbl_fehler_check.Text = "Fehler: Download nicht möglich -" & If(OhneVertrag <> "", " kein gültiger Wartungsvertrag für " & Mid(OhneVertrag, 3), "") &
+                                    If(NichtFreigegeben <> "", If(OhneVertrag <> "", ";", "") & " nicht freigegeben: " & Mid(NichtFreigegeben, 3), "")
             lbl_fehler_check.Visible = True
         End If
     End Function
 
     ''' <summary>
     ''' Eine Zeile der Liste: Compare_Version entscheidet, Check zeigt "Herunterladen..." nur bei
-    ''' Freigabe ("1") und gültigem Wartungsvertrag, sonst kommt der Grund zu Gruende. Ordner ist der
-    ''' Name des Programms in gvview und sein Ordner unter gvDL_Verz.
+    ''' Freigabe ("1") und gültigem Wartungsvertrag, sonst kommt der Name zu OhneVertrag bzw.
+    ''' NichtFreigegeben. Ordner ist der Name des Programms in gvview und sein Ordner unter gvDL_Verz.
     ''' </summary>
-    Private Function Zeile_prüfen(ByVal Zeile As Integer, ByVal SQLVersion As String, ByVal ProgVersion As String, ByVal Download_aktiv As String, ByVal Programm As String, ByVal Ordner As String, ByRef Gruende As String) As Boolean
+    Private Function Zeile_prüfen(ByVal Zeile As Integer, ByVal SQLVersion As String, ByVal ProgVersion As String, ByVal Download_aktiv As String, ByVal Programm As String, ByVal Ordner As String, ByRef OhneVertrag As String, ByRef NichtFreigegeben As String) As Boolean
         Dim Name As String = Trim(DGV_Installed.Item("Programmname", Zeile).Value)
         Zeile_prüfen = Compare_Version(SQLVersion, ProgVersion, Programm)
         DGV_Installed.Item("Check", Zeile).Value = "Jetzt prüfen"
@@ -200,9 +202,9 @@ Partial Public Class Konfig
         Else
             DGV_Installed.Item("available_version", Zeile).Value = "verfügbar: " & SQLVersion
             If Download_aktiv <> "1" Then
-                Gruende &= "; " & Name & ": Download nicht freigegeben"
+                NichtFreigegeben &= ", " & Name
             ElseIf SWS_Compare(Programm) = False Then
-                Gruende &= "; " & Name & ": kein gültiger Wartungsvertrag"
+                OhneVertrag &= ", " & Name
             Else
                 DGV_Installed.Item("Check", Zeile).Value = "Herunterladen..."
                 If AnschreibenAvailable(Ordner) Then DGV_Installed.Item("Info", Zeile).Value = My.Resources.Resources.Info_24

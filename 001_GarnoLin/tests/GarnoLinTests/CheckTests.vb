@@ -17,18 +17,24 @@ Public Class UpdateServer
     End Sub
 
     Public Sub Starten()
+        Assert.False(Offen(), "Port 443 ist schon belegt")
         server = Process.Start(New ProcessStartInfo("mono", """" & Wurzel & "/stubs/UpdateServer/bin/Debug/net48/UpdateServer.exe"" """ &
                                                     Wurzel & "/stubs/UpdateServer/data"" """ & Path.GetTempPath() & "GarnoLinTests-Meldungen.log""") With {.UseShellExecute = False})
         For i = 1 To 100
-            Try
-                Using c As New TcpClient("127.0.0.1", 443)
-                End Using
-                Return
-            Catch ex As SocketException
-                Thread.Sleep(100)
-            End Try
+            If Offen() Then Return
+            Thread.Sleep(100)
         Next
     End Sub
+
+    Private Shared Function Offen() As Boolean
+        Try
+            Using c As New TcpClient("127.0.0.1", 443)
+            End Using
+            Return True
+        Catch ex As SocketException
+            Return False
+        End Try
+    End Function
 
     Public Sub Beenden() Implements IDisposable.Dispose
         server.Kill()
@@ -77,7 +83,7 @@ Public Class CheckTests
                                    Return k.lbl_fehler_check.Text
                                End Function)
 
-        Assert.Equal("Fehler: Download nicht möglich - dental/ortho Express: kein gültiger Wartungsvertrag; eArchiv: kein gültiger Wartungsvertrag", fehler)
+        Assert.Equal("Fehler: Download nicht möglich - kein gültiger Wartungsvertrag für dental/ortho Express, eArchiv", fehler)
         Assert.Equal({" dental/ortho Express|verfügbar: 6.3.0|Jetzt prüfen", " dental Vision|aktuell     |Jetzt prüfen", " eArchiv|verfügbar: 3.5.0|Jetzt prüfen",
                       " express Timer|aktuell     |Jetzt prüfen", " express Organizer|aktuell     |Jetzt prüfen"}, Zeilen(k))
         Assert.Equal(Color.FromArgb(230, 200, 0).ToArgb(), Farbe(k))
@@ -122,8 +128,8 @@ Public Class CheckTests
 
     <Theory>
     <InlineData("1", 1, "Herunterladen...", "")>
-    <InlineData("1", -1, "Jetzt prüfen", "Fehler: Download nicht möglich - dental/ortho Express: kein gültiger Wartungsvertrag")>
-    <InlineData("0", 1, "Jetzt prüfen", "Fehler: Download nicht möglich - dental/ortho Express: Download nicht freigegeben")>
+    <InlineData("1", -1, "Jetzt prüfen", "Fehler: Download nicht möglich - kein gültiger Wartungsvertrag für dental/ortho Express")>
+    <InlineData("0", 1, "Jetzt prüfen", "Fehler: Download nicht möglich - nicht freigegeben: dental/ortho Express")>
     Public Sub HerunterladenNurMitFreigabeUndGültigemVertrag(aktiv As String, tage As Integer, link As String, fehler As String)
         Dim k = Praxis.Laufend()
         gvsql_ex_version = "9.0" : gvsql_dv_version = gvDVVersion : gvsql_ea_version = gvEAVersion : gvsql_et_version = gvETVersion : gvsql_eo_version = gvEOVersion
