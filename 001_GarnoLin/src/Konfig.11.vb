@@ -278,10 +278,41 @@ Partial Public Class Konfig
     ''' </summary>
     Private Sub DGV_Installed_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles DGV_Installed.CellContentClick
         If e.RowIndex < 0 Then Exit Sub
+        ' Der Ordner des Programms unter gvDL_Verz und der Name, den Check_inst_files prüft
+        Dim Ordner As String = "", Inst_Ordner As String = ""
+        Select Case DGV_Installed.Item("Programmname", e.RowIndex).Value
+            Case " dental/ortho Express" : Ordner = "Express" : Inst_Ordner = "Express"
+            Case " dental Vision" : Ordner = "Dentvis" : Inst_Ordner = "dentvis"
+            Case " eArchiv" : Ordner = "eArchiv" : Inst_Ordner = "eArchiv"
+            Case " express Timer" : Ordner = "Timer" : Inst_Ordner = "Timer"
+            Case " express Organizer" : Ordner = "Organizer" : Inst_Ordner = "Organizer"
+        End Select
         Select Case DGV_Installed.Columns(e.ColumnIndex).Name
             Case "Check"
                 If DGV_Installed.Item(e.ColumnIndex, e.RowIndex).Value = "Jetzt prüfen" Then
                     cmd_check_Click_1(sender, e)
+                ElseIf DGV_Installed.Item(e.ColumnIndex, e.RowIndex).Value = "Herunterladen..." Then
+                    cmd_Download_Click(sender, e)
+                End If
+            Case "Info"
+                ' Das Info-Bild steht nur bei einem Update mit Anschreiben.
+                If DGV_Installed.Item("Check", e.RowIndex).Value = "Herunterladen..." AndAlso AnschreibenAvailable(Ordner) Then
+                    gvDonwloadOnlyAnschreiben = True
+                    cmd_Download_Click(sender, e)
+                End If
+            Case "install"
+                If DGV_Installed.Item(e.ColumnIndex, e.RowIndex).Value = "Update installieren" Then
+                    Check_inst_files(Inst_Ordner, e.RowIndex, "install")
+                End If
+            Case "open_folder"
+                If DGV_Installed.Item(e.ColumnIndex, e.RowIndex).Value <> "" Then
+                    Try
+                        Process.Start(gvDL_Verz & "\" & Ordner)
+                    Catch ex As Exception
+                        gvfs = File.AppendText(gvLogDateiname)
+                        gvfs.WriteLine(Now & "   DGV_Installed: Ordner '" & gvDL_Verz & "\" & Ordner & "' konnte nicht geöffnet werden: " & ex.Message)
+                        gvfs.Close()
+                    End Try
                 End If
         End Select
     End Sub

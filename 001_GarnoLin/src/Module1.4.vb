@@ -491,10 +491,11 @@ Partial Module Module1
 
     Private Function LiegtImOrdner(ordner As String, datei As String) As Boolean
         Try
-            Dim basis As String = Path.GetFullPath(ordner & "\").TrimEnd("\"c) & "\"
+            Dim basis As String = Path.GetFullPath(ordner & "\").TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
             Dim ziel As String = Path.GetFullPath(ordner & "\" & datei)
             ' Strictly inside only: the folder itself or an empty name gives False. Ending basis
-            ' with exactly one backslash stops "C:\Setups2\a.exe" from matching "C:\Setups".
+            ' with exactly one separator stops "C:\Setups2\a.exe" from matching "C:\Setups".
+            ' GetFullPath gives the system's separator ("/" under Mono with MONO_IOMAP).
             ' Subfolders such as "sub\a.exe" count as inside.
             Return ziel.StartsWith(basis, StringComparison.OrdinalIgnoreCase) AndAlso ziel.Length > basis.Length
         Catch ex As Exception

@@ -125,23 +125,31 @@ Module UpdateServer
             Senden(ctx, 404, "Not Found")
             Return
         End If
-        Dim inhalt As Byte() = File.ReadAllBytes(datei)
-        Dim von As Long = 0, bis As Long = inhalt.Length - 1
-        Dim bereich = RegularExpressions.Regex.Match(If(ctx.Request.Headers("Range"), ""), "^bytes=(\d+)-(\d*)$")
-        If bereich.Success Then
-            von = CLng(bereich.Groups(1).Value)
-            If bereich.Groups(2).Value <> "" Then bis = Math.Min(bis, CLng(bereich.Groups(2).Value))
-            If von > bis Then
-                ctx.Response.AddHeader("Content-Range", "bytes */" & inhalt.Length)
-                Senden(ctx, 416, "Range Not Satisfiable")
-                Return
+        Using inhalt As New FileStream(datei, FileMode.Open, FileAccess.Read)
+            Dim von As Long = 0, bis As Long = inhalt.Length - 1
+            Dim bereich = RegularExpressions.Regex.Match(If(ctx.Request.Headers("Range"), ""), "^bytes=(\d+)-(\d*)$")
+            If bereich.Success Then
+                von = CLng(bereich.Groups(1).Value)
+                If bereich.Groups(2).Value <> "" Then bis = Math.Min(bis, CLng(bereich.Groups(2).Value))
+                If von > bis Then
+                    ctx.Response.AddHeader("Content-Range", "bytes */" & inhalt.Length)
+                    Senden(ctx, 416, "Range Not Satisfiable")
+                    Return
+                End If
+                ctx.Response.StatusCode = 206
+                ctx.Response.AddHeader("Content-Range", "bytes " & von & "-" & bis & "/" & inhalt.Length)
             End If
-            ctx.Response.StatusCode = 206
-            ctx.Response.AddHeader("Content-Range", "bytes " & von & "-" & bis & "/" & inhalt.Length)
-        End If
-        ctx.Response.ContentType = "application/octet-stream"
-        ctx.Response.ContentLength64 = bis - von + 1
-        ctx.Response.OutputStream.Write(inhalt, CInt(von), CInt(bis - von + 1))
+            ctx.Response.ContentType = "application/octet-stream"
+            ctx.Response.ContentLength64 = bis - von + 1
+            ' In Stücken, so dass auch große Dateien nicht ganz in den Speicher müssen
+            inhalt.Position = von
+            Dim puffer(65535) As Byte, rest As Long = bis - von + 1
+            Do While rest > 0
+                Dim n As Integer = inhalt.Read(puffer, 0, CInt(Math.Min(puffer.Length, rest)))
+                ctx.Response.OutputStream.Write(puffer, 0, n)
+                rest -= n
+            Loop
+        End Using
     End Sub
 
     Private Sub Senden(ctx As HttpListenerContext, status As Integer, text As String)

@@ -16,10 +16,13 @@ Public Class UpdateServer
         Starten()
     End Sub
 
-    Public Sub Starten()
+    Public Shared ReadOnly Daten As String = Wurzel & "/stubs/UpdateServer/data"
+    Public Shared ReadOnly Meldungen As String = Path.GetTempPath() & "GarnoLinTests-Meldungen.log"
+
+    Public Sub Starten(Optional datenordner As String = Nothing)
         Assert.False(Offen(), "Port 443 ist schon belegt")
         server = Process.Start(New ProcessStartInfo("mono", """" & Wurzel & "/stubs/UpdateServer/bin/Debug/net48/UpdateServer.exe"" """ &
-                                                    Wurzel & "/stubs/UpdateServer/data"" """ & Path.GetTempPath() & "GarnoLinTests-Meldungen.log""") With {.UseShellExecute = False})
+                                                    If(datenordner, Daten) & """ """ & Meldungen & """") With {.UseShellExecute = False})
         For i = 1 To 100
             If Offen() Then Return
             Thread.Sleep(100)

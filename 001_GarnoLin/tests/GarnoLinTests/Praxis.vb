@@ -16,12 +16,18 @@ Public NotInheritable Class Praxis
 
     ''' <summary>Legt die Beispielpraxis neu an und richtet die Umgebung darauf.</summary>
     Public Shared Sub Installieren()
+        SyncLock offen
+            offen.Clear()
+        End SyncLock
         If Directory.Exists(Root) Then Directory.Delete(Root, True)
         For Each name In {"PUBLIC", "APPDATA", "TEMP", "windir"}
             Directory.CreateDirectory(Path.Combine(Root, name.ToLower()))
             Environment.SetEnvironmentVariable(name, Path.Combine(Root, name.ToLower()))
         Next
         Directory.CreateDirectory(Path.Combine(Root, "windir", "system32"))
+        ' Unter dem Testhost ist Application.StartupPath dessen Ordner: dort startet das Programm den Betrachter.
+        Dim betrachter = Path.Combine(Application.StartupPath, "SumatraPDF.exe")
+        If Not File.Exists(betrachter) Then File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SumatraPDF.exe"), betrachter)
         ' Unter Windows derselbe Name wie TEMP; Splitten liest ihn so.
         Environment.SetEnvironmentVariable("Temp", Path.Combine(Root, "temp"))
         Environment.SetEnvironmentVariable("ComSpec", "cmd.exe")
@@ -81,7 +87,7 @@ Public NotInheritable Class Praxis
         Return True
     End Function
 
-    ''' <summary>Beantwortet die nächsten Meldungsfenster der Reihe nach und merkt sich ihre Texte.</summary>
+    ''' <summary>Beantwortet die nächsten modalen Fenster der Reihe nach und merkt sich ihre Texte (sonst Namen).</summary>
     Public Shared Sub Antworten(ParamArray ergebnisse As DialogResult())
         SyncLock offen
             For Each e In ergebnisse
@@ -94,10 +100,11 @@ Public NotInheritable Class Praxis
     Private Shared Sub Prüfen(state As Object)
         Steuerung.BeginInvoke(Sub()
                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                      If f.GetType().Name <> "MessageBoxForm" OrElse Not f.Visible Then Continue For
+                                      If Not f.Modal OrElse Not f.Visible Then Continue For
                                       SyncLock offen
                                           If offen.Count = 0 Then Return
-                                          Meldungen.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                                          Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                          Meldungen.Add(If(text Is Nothing, f.Name, CStr(text.GetValue(f))))
                                           f.DialogResult = offen.Dequeue()
                                       End SyncLock
                                   Next
