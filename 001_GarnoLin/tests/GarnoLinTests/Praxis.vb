@@ -45,6 +45,13 @@ Public NotInheritable Class Praxis
     ''' </summary>
     Public Shared Function Starten(Optional wiederherstellen As Boolean = True) As Konfig
         Dim k = UI(Function()
+                       ' Die Hinweise in Module1 leben wie im Programm länger als ein Fenster: sie gehen nicht mit ihm.
+                       Dim alt = Global.GarnoLin.My.MyProject.Forms.m_Konfig
+                       If alt IsNot Nothing Then
+                           For Each f In alt.OwnedForms
+                               alt.RemoveOwnedForm(f)
+                           Next
+                       End If
                        Global.GarnoLin.My.MyProject.Forms.Konfig = Nothing
                        Global.GarnoLin.My.MyProject.Forms.Konfig.Show()
                        Return Global.GarnoLin.My.MyProject.Forms.Konfig
