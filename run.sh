@@ -8,14 +8,13 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 home="${GARNOLIN_HOME:-$HOME/.garnolin}"
-[ -f 001_GarnoLin/src/bin/Debug/net48/GarnoLin.exe ] || dotnet build 001_GarnoLin/src/GarnoLin.vbproj
+[ -f 001_GarnoLin/src/bin/Debug/net48/GarnoLin.exe ] || dotnet build QuaroZo.sln
 mkdir -p "$home"/{public,appdata,temp,windir/system32}
 export PUBLIC="$home/public" APPDATA="$home/appdata" TEMP="$home/temp" Temp="$home/temp" windir="$home/windir" \
        ComSpec=cmd.exe COMPUTERNAME="$(hostname)" MONO_IOMAP=all MONO_REGISTRY_PATH="$home/registry" \
        TASKSCHEDULER_FILE="$home/tasks.txt" PATH="$PWD/stubs/cmd/path:$PATH"
 if [ "${1:-}" = "--server" ]; then
   shift; bash stubs/UpdateServer/setup.sh
-  [ -f stubs/UpdateServer/bin/Debug/net48/UpdateServer.exe ] || dotnet build stubs/UpdateServer/UpdateServer.vbproj
   mono stubs/UpdateServer/bin/Debug/net48/UpdateServer.exe "$PWD/stubs/UpdateServer/data" "$home/updateserver.log" &
   trap "kill $!" EXIT
 fi
