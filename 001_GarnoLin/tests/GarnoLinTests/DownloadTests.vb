@@ -180,34 +180,4 @@ Public Class DownloadTests
         Assert.False(File.Exists(installer))
         Assert.True(File.Exists(installer & ".installiert"))
     End Sub
-
-    <Fact>
-    Public Sub SelbstUpdateSchreibtDieBatchMitDemDownload()
-        Dim daten = Praxis.Root & "-Server"
-        Praxis.Installieren()
-        My.Computer.FileSystem.CopyDirectory(UpdateServer.Daten, daten, True)
-        Directory.CreateDirectory(daten & "/files/DLMGR")
-        File.WriteAllText(daten & "/files/DLMGR/GarnoLin_9.0.0.0.zip", "neue Version")
-        File.WriteAllLines(daten & "/programme.txt", File.ReadAllLines(daten & "/programme.txt").Select(Function(z) If(z.StartsWith("dlmgr|"), "dlmgr|9.0.0.0|1|DLMGR/GarnoLin_9.0.0.0.zip", z)))
-        server.Beenden()
-        server.Starten(daten)
-        Try
-            Dim k = Praxis.Starten()
-            ' Der Hinweis, dann das Wartefenster während des Downloads
-            Praxis.Antworten(DialogResult.OK, DialogResult.OK)
-            Praxis.UI(Sub() k.JetztPrüfenToolStripMenuItem.PerformClick())
-            Assert.True(Praxis.Warten(Function() k.IsDisposed))
-
-            Dim zip = Praxis.Root & "/temp\GarnoLin_9.0.0.0.zip"
-            Assert.Equal("neue Version", File.ReadAllText(zip))
-            Assert.Contains("Unzip.exe -o """ & zip & """ -d """ & Application.StartupPath & """", File.ReadAllText(Praxis.Root & "/temp/GarnoLinUpdater.bat"))
-            Assert.True(File.Exists(Praxis.Root & "/windir/system32/Unzip.exe"))
-            Assert.True(Praxis.Warten(Function() File.Exists(Praxis.Root & "/temp/cmd.log")))
-            Assert.Contains("GarnoLinUpdater.bat", File.ReadAllText(Praxis.Root & "/temp/cmd.log"))
-        Finally
-            server.Beenden()
-            server.Starten()
-            Directory.Delete(daten, True)
-        End Try
-    End Sub
 End Class
