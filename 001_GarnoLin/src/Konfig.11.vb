@@ -51,7 +51,7 @@ Partial Public Class Konfig
             gvfs.Close()
             lbl_fehler_check.Text = "Fehler: Die Praxis ist in der Update-Datenbank nicht vorhanden"
             lbl_fehler_check.Visible = True
-            Timer_neu_starten()
+            Chk_timer_CheckedChanged(sender, e)
             Exit Sub
         End If
         gvPraxis_in_MySQL_vorhanden = True
@@ -134,7 +134,7 @@ Partial Public Class Konfig
         gvfs = File.AppendText(gvLogDateiname)
         gvfs.WriteLine(Now & "   cmd_check_Click_1: Ende Prüfung auf Updates, Updates verfügbar = " & Updates_vorhanden)
         gvfs.Close()
-        Timer_neu_starten()
+        Chk_timer_CheckedChanged(sender, e)
 
         ' Setup-Dateien: neu, wenn sie im Zielordner fehlen oder ihre Größe abweicht
         Check_cfsetups()
@@ -252,25 +252,7 @@ Partial Public Class Konfig
             Dim Hinweis As New Verbindungsfehler
             Hinweis.Show()
         End If
-        Timer_neu_starten()
-    End Sub
-
-    ''' <summary>
-    ''' Stellt die Timer nach der Prüfung wieder nach den Einstellungen, wie nach einem Download.
-    ''' </summary>
-    Private Sub Timer_neu_starten()
-        If Chk_timer.Checked = True Then
-            Timer_auto_check.Enabled = True
-            Timer_auto_check.Interval = CInt(txt_std_check.Text) * 3600000
-            Timer_next_check.Enabled = True
-            lbl_next_check.Visible = True
-            gvNextCheckIn = CDbl(txt_std_check.Text) * 3600
-        End If
-        If Chk_timer.Checked = False Then
-            Timer_auto_check.Enabled = False
-            Timer_next_check.Enabled = False
-            lbl_next_check.Visible = False
-        End If
+        Chk_timer_CheckedChanged(Me, EventArgs.Empty)
     End Sub
 
     ''' <summary>

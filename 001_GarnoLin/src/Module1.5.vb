@@ -467,8 +467,8 @@ Verbindungstest:
     ''' DV-Einstellungen enthält, sonst der Pfad der gefundenen DVManager.ini, sonst "".
     ''' </summary>
     Function GetPathDVmanager()
-        If gvPathCfAppCfg <> "" AndAlso INI_Read("Standard.DV", "Server", gvPathCfAppCfg) <> "?" _
-                AndAlso INI_Read("Standard.DV", "Server", gvPathCfAppCfg) <> "" Then
+        Dim DV_Server As String = If(gvPathCfAppCfg <> "", INI_Read("Standard.DV", "Server", gvPathCfAppCfg), "")
+        If DV_Server <> "?" AndAlso DV_Server <> "" Then
             gvPathDVmanager = "migriert"
         ElseIf File.Exists(gvCFAppRoot & "\dentvis\DVManager.ini") Then
             gvPathDVmanager = gvCFAppRoot & "\dentvis\DVManager.ini"
