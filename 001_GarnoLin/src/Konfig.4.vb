@@ -11,14 +11,24 @@ Partial Public Class Konfig
     ''' Everytime the window size changes, this method is called.
     ''' </summary>
     Private Sub Konfig_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
-        If Me.WindowState = FormWindowState.Minimized Then
+        ' Not while a hidden window is shown again: Mono shows it minimized first, before the
+        ' Normal state set by Restore takes effect.
+        If Me.WindowState = FormWindowState.Minimized And Not wirdGezeigt Then
             ' Hidden, the window is in no taskbar. ShowInTaskbar is left alone: Mono builds the
-            ' window anew when it changes and raises Load again, and it would show the hidden
-            ' window minimized again on Restore, so the state goes back to Normal.
+            ' window anew when it changes, raises Load again and loses the minimized state, which
+            ' tells the rest of the program that it runs in the tray.
             Me.Hide()
-            Me.WindowState = FormWindowState.Normal
         End If
     End Sub
+
+    Dim wirdGezeigt As Boolean
+
+    Protected Overrides Sub SetVisibleCore(value As Boolean)
+        wirdGezeigt = value And Not Me.Visible
+        MyBase.SetVisibleCore(value)
+        wirdGezeigt = False
+    End Sub
+
     Public Sub WiederherstellenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles WiederherstellenToolStripMenuItem.Click
         Me.WindowState = FormWindowState.Normal
         Me.ShowInTaskbar = True

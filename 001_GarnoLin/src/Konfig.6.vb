@@ -172,6 +172,12 @@ Partial Public Class Konfig
             If worker_wait.IsBusy Then
                 worker_wait.CancelAsync()
                 worker_wait.Dispose()
+                ' Mono raises no Disposed for a BackgroundWorker, and until the wait dialog's thread
+                ' has ended it, the modal dialog keeps this window disabled, which does not close.
+                worker_wait_Disposed(worker_wait, EventArgs.Empty)
+                Do While worker_wait.IsBusy
+                    Application.DoEvents()
+                Loop
             End If
             Dim bthread As New System.Threading.Thread(AddressOf Start_SelfUpdate)
             bthread.Start()
