@@ -180,4 +180,51 @@ Public Class DownloadTests
         Assert.False(File.Exists(installer))
         Assert.True(File.Exists(installer & ".installiert"))
     End Sub
+
+    <Fact>
+    Public Sub SelbstUpdateAusDemInfobereichStartetNeuMitDenArgumenten()
+        Assert.Contains("GarnoLin.exe"" " & Command(), SelbstUpdate(True))
+    End Sub
+
+    <Fact>
+    Public Sub SelbstUpdateAusDemFensterMeldetSichUndSchließtDasWartefenster()
+        Assert.Contains("GarnoLin.exe""" & Environment.NewLine, SelbstUpdate(False))
+        Assert.Contains("Es muss zuerst die neuste Version vom Download Manager", Praxis.Meldungen.Last())
+    End Sub
+
+    ''' <summary>
+    ''' Der Server bietet den Download Manager 9.0.0.0 an: die Prüfung lädt ihn, schreibt Unzip.exe und die
+    ''' Batch mit dem Pfad des Downloads, startet sie und schließt das Programm. Gibt die Batch zurück.
+    ''' </summary>
+    Private Function SelbstUpdate(imInfobereich As Boolean) As String
+        Dim daten = Praxis.Root & "-Server"
+        Praxis.Installieren()
+        My.Computer.FileSystem.CopyDirectory(UpdateServer.Daten, daten, True)
+        Directory.CreateDirectory(daten & "/files/DLMGR")
+        File.WriteAllText(daten & "/files/DLMGR/GarnoLin_9.0.0.0.zip", "neue Version")
+        File.WriteAllLines(daten & "/programme.txt", File.ReadAllLines(daten & "/programme.txt").Select(Function(z) If(z.StartsWith("dlmgr|"), "dlmgr|9.0.0.0|1|DLMGR/GarnoLin_9.0.0.0.zip", z)))
+        server.Beenden()
+        server.Starten(daten)
+        Try
+            Dim k = Praxis.Starten(Not imInfobereich)
+            ' Im Fenster erst der Hinweis, dann das Wartefenster, das das Programm selbst schließt
+            If Not imInfobereich Then Praxis.Antworten(DialogResult.OK)
+            Praxis.UI(Sub() k.JetztPrüfenToolStripMenuItem.PerformClick())
+            Assert.True(Praxis.Warten(Function() k.IsDisposed))
+
+            Dim zip = Praxis.Root & "/temp\GarnoLin_9.0.0.0.zip"
+            Assert.Equal("neue Version", File.ReadAllText(zip))
+            Dim batch = File.ReadAllText(Praxis.Root & "/temp/GarnoLinUpdater.bat")
+            Assert.Contains("Unzip.exe -o """ & zip & """ -d """ & Application.StartupPath & """", batch)
+            Assert.True(File.Exists(Praxis.Root & "/windir/system32/Unzip.exe"))
+            Assert.True(Praxis.Warten(Function() File.Exists(Praxis.Root & "/temp/cmd.log")))
+            Assert.Contains("GarnoLinUpdater.bat", File.ReadAllText(Praxis.Root & "/temp/cmd.log"))
+            Return batch
+        Finally
+            gvDo_Selfupdate = False
+            server.Beenden()
+            server.Starten()
+            Directory.Delete(daten, True)
+        End Try
+    End Function
 End Class
