@@ -10,6 +10,7 @@ Public Class DownloadTests
     Implements IClassFixture(Of UpdateServer)
     Private ReadOnly server As UpdateServer
     Private Shared ReadOnly Updates As String = Praxis.Root & "/forum/### CF Programm Updates ###"
+    Private Shared ReadOnly Serverdaten As String = Praxis.Root & "-Server"
 
     Public Sub New(server As UpdateServer)
         Me.server = server
@@ -80,14 +81,11 @@ Public Class DownloadTests
 
     <Fact>
     Public Sub AbbrechenLässtKeineDateiZurück()
-        Dim daten = Path.Combine(Praxis.Root & "-Server")
-        Praxis.Installieren()
-        My.Computer.FileSystem.CopyDirectory(UpdateServer.Daten, daten, True)
-        Using groß As New FileStream(daten & "/files/Express/Express_Update_6.3.0.exe", FileMode.Create)
-            groß.SetLength(1024L * 1024 * 1024)
-        End Using
-        server.Beenden()
-        server.Starten(daten)
+        MitServerdaten(Sub(daten)
+                           Using groß As New FileStream(daten & "/files/Express/Express_Update_6.3.0.exe", FileMode.Create)
+                               groß.SetLength(1024L * 1024 * 1024)
+                           End Using
+                       End Sub)
         Try
             Dim k = Geprüft()
             Dim datei = Updates & "/Express/Express_Update_6.3.0.exe"
@@ -105,23 +103,18 @@ Public Class DownloadTests
             Assert.True(gvDownload_canceled)
             Assert.Contains("cancel=X", File.ReadAllLines(UpdateServer.Meldungen).Last())
         Finally
-            server.Beenden()
-            server.Starten()
-            Directory.Delete(daten, True)
+            OhneServerdaten()
         End Try
     End Sub
 
     <Fact>
     Public Sub ZuWenigPlatzHältDenDownloadMitHinweisAuf()
-        Dim daten = Praxis.Root & "-Server"
-        Praxis.Installieren()
-        My.Computer.FileSystem.CopyDirectory(UpdateServer.Daten, daten, True)
         ' Größer als der freie Platz jeder Platte hier, doch dünn belegt
-        Using groß As New FileStream(daten & "/files/cfsetups/CFSetupHelper.exe", FileMode.Create)
-            groß.SetLength(1024L * 1024 * 1024 * 1024)
-        End Using
-        server.Beenden()
-        server.Starten(daten)
+        MitServerdaten(Sub(daten)
+                           Using groß As New FileStream(daten & "/files/cfsetups/CFSetupHelper.exe", FileMode.Create)
+                               groß.SetLength(1024L * 1024 * 1024 * 1024)
+                           End Using
+                       End Sub)
         Try
             Dim k = Praxis.Starten()
             Praxis.Antworten(DialogResult.OK)
@@ -132,9 +125,7 @@ Public Class DownloadTests
             Assert.True(File.Exists(Praxis.Root & "/forum/CFSETUPS/CFServerTools.msi"))
             Assert.Contains("Schwellwert von 2048 MB unterschritten", File.ReadAllText(gvLogDateiname))
         Finally
-            server.Beenden()
-            server.Starten()
-            Directory.Delete(daten, True)
+            OhneServerdaten()
         End Try
     End Sub
 
@@ -197,14 +188,11 @@ Public Class DownloadTests
     ''' Batch mit dem Pfad des Downloads, startet sie und schließt das Programm. Gibt die Batch zurück.
     ''' </summary>
     Private Function SelbstUpdate(imInfobereich As Boolean) As String
-        Dim daten = Praxis.Root & "-Server"
-        Praxis.Installieren()
-        My.Computer.FileSystem.CopyDirectory(UpdateServer.Daten, daten, True)
-        Directory.CreateDirectory(daten & "/files/DLMGR")
-        File.WriteAllText(daten & "/files/DLMGR/GarnoLin_9.0.0.0.zip", "neue Version")
-        File.WriteAllLines(daten & "/programme.txt", File.ReadAllLines(daten & "/programme.txt").Select(Function(z) If(z.StartsWith("dlmgr|"), "dlmgr|9.0.0.0|1|DLMGR/GarnoLin_9.0.0.0.zip", z)))
-        server.Beenden()
-        server.Starten(daten)
+        MitServerdaten(Sub(daten)
+                           Directory.CreateDirectory(daten & "/files/DLMGR")
+                           File.WriteAllText(daten & "/files/DLMGR/GarnoLin_9.0.0.0.zip", "neue Version")
+                           File.WriteAllLines(daten & "/programme.txt", File.ReadAllLines(daten & "/programme.txt").Select(Function(z) If(z.StartsWith("dlmgr|"), "dlmgr|9.0.0.0|1|DLMGR/GarnoLin_9.0.0.0.zip", z)))
+                       End Sub)
         Try
             Dim k = Praxis.Starten(Not imInfobereich)
             ' Im Fenster erst der Hinweis, dann das Wartefenster, das das Programm selbst schließt
@@ -222,9 +210,23 @@ Public Class DownloadTests
             Return batch
         Finally
             gvDo_Selfupdate = False
-            server.Beenden()
-            server.Starten()
-            Directory.Delete(daten, True)
+            OhneServerdaten()
         End Try
     End Function
+
+    ''' <summary>Die Beispielpraxis frisch, der Update-Server mit einer Kopie seiner Daten, die ändern anpasst.</summary>
+    Private Sub MitServerdaten(ändern As Action(Of String))
+        Praxis.Installieren()
+        My.Computer.FileSystem.CopyDirectory(UpdateServer.Daten, Serverdaten, True)
+        ändern(Serverdaten)
+        server.Beenden()
+        server.Starten(Serverdaten)
+    End Sub
+
+    ''' <summary>Der Update-Server wieder mit seinen eigenen Daten.</summary>
+    Private Sub OhneServerdaten()
+        server.Beenden()
+        server.Starten()
+        Directory.Delete(Serverdaten, True)
+    End Sub
 End Class
