@@ -22,4 +22,4 @@ if [ "${1:-}" = "--sample" ]; then shift; bash 001_GarnoLin/sample/install.sh "$
 # The program folder: the program removes libraries from it at start and loads them from itself.
 rm -rf "$home/app" && cp -r 001_GarnoLin/src/bin/Debug/net48 "$home/app" && cd "$home/app"
 if [ -n "${DISPLAY:-}" ]; then mono GarnoLin.exe "$@"; exit; fi
-xvfb-run -a -s "-screen 0 1280x1024x24" sh -c 'openbox >/dev/null 2>&1 & exec mono GarnoLin.exe "$@"' sh "$@"
+xvfb-run -a -s "-screen 0 1280x1024x24" sh -c 'fluxbox >/dev/null 2>&1 & exec mono GarnoLin.exe "$@"' sh "$@"

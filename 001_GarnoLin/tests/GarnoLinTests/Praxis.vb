@@ -13,6 +13,7 @@ Public NotInheritable Class Praxis
     Private Shared fenster As Control
     Private Shared offen As New Queue(Of DialogResult)
     Private Shared wächter As System.Threading.Timer
+    Private Shared ReadOnly gestartet As New List(Of Konfig)
 
     ''' <summary>Legt die Beispielpraxis neu an und richtet die Umgebung darauf.</summary>
     Public Shared Sub Installieren()
@@ -54,15 +55,17 @@ Public NotInheritable Class Praxis
                        End If
                        Global.GarnoLin.My.MyProject.Forms.Konfig = Nothing
                        Global.GarnoLin.My.MyProject.Forms.Konfig.Show()
+                       gestartet.Add(Global.GarnoLin.My.MyProject.Forms.Konfig)
                        Return Global.GarnoLin.My.MyProject.Forms.Konfig
                    End Function)
         If UI(Function() k.Postgreserver.Text <> "Bitte den Postgre-Server angeben") Then
             Assert.True(Warten(Function() Not k.Visible, 10))
             If wiederherstellen Then
-                ' Wie ein Benutzer erst, wenn der Fenstermanager das Minimieren abgeschlossen hat.
+                ' Wie ein Benutzer erst, wenn der Fenstermanager das Minimieren abgeschlossen hat, und danach, bis er
+                ' das Fenster wiederhergestellt hat.
                 Thread.Sleep(2000)
                 UI(Sub() k.WiederherstellenToolStripMenuItem.PerformClick())
-                Assert.True(Warten(Function() k.Visible, 10))
+                Assert.True(Warten(Function() k.Visible AndAlso k.WindowState = FormWindowState.Normal, 10))
             End If
         End If
         Return k
@@ -139,6 +142,9 @@ Public NotInheritable Class Praxis
                     t.SetApartmentState(ApartmentState.STA)
                     t.Start()
                     bereit.WaitOne()
+                    ' Monos NotifyIcon tritt nicht in den Container des Fensters ein und geht nicht mit ihm. Steht
+                    ' sein Symbol noch im Infobereich, wartet beim Entladen der Testdomäne sein Finalizer endlos.
+                    AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() UI(Sub() gestartet.ForEach(Sub(k) k.icon_app_tray.Dispose()))
                 End If
                 Return fenster
             End SyncLock
