@@ -150,6 +150,10 @@ Partial Public Class Konfig
         Try
             ' components is Nothing when the designer created no components that need it, so it is
             ' checked before disposing.
+            ' Mono's NotifyIcon does not join the components container. Left to its finalizer, it
+            ' waits at exit for a message of the tray window that never comes, and the program
+            ' does not end.
+            If disposing Then icon_app_tray.Dispose()
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If

@@ -13,7 +13,6 @@ Public NotInheritable Class Praxis
     Private Shared fenster As Control
     Private Shared offen As New Queue(Of DialogResult)
     Private Shared wächter As System.Threading.Timer
-    Private Shared ReadOnly gestartet As New List(Of Konfig)
 
     ''' <summary>Legt die Beispielpraxis neu an und richtet die Umgebung darauf.</summary>
     Public Shared Sub Installieren()
@@ -55,7 +54,6 @@ Public NotInheritable Class Praxis
                        End If
                        Global.GarnoLin.My.MyProject.Forms.Konfig = Nothing
                        Global.GarnoLin.My.MyProject.Forms.Konfig.Show()
-                       gestartet.Add(Global.GarnoLin.My.MyProject.Forms.Konfig)
                        Return Global.GarnoLin.My.MyProject.Forms.Konfig
                    End Function)
         If UI(Function() k.Postgreserver.Text <> "Bitte den Postgre-Server angeben") Then
@@ -142,9 +140,9 @@ Public NotInheritable Class Praxis
                     t.SetApartmentState(ApartmentState.STA)
                     t.Start()
                     bereit.WaitOne()
-                    ' Monos NotifyIcon tritt nicht in den Container des Fensters ein und geht nicht mit ihm. Steht
-                    ' sein Symbol noch im Infobereich, wartet beim Entladen der Testdomäne sein Finalizer endlos.
-                    AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() UI(Sub() gestartet.ForEach(Sub(k) k.icon_app_tray.Dispose()))
+                    ' Das laufende Fenster geht vor dem Entladen der Testdomäne wie beim Beenden: steht sein Symbol
+                    ' noch im Infobereich, wartet unter Mono sonst dessen Finalizer endlos.
+                    AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() UI(Sub() Global.GarnoLin.My.MyProject.Forms.m_Konfig?.Dispose())
                 End If
                 Return fenster
             End SyncLock

@@ -100,6 +100,19 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub BeendenNimmtDasSymbolAusDemInfobereichMit()
+        Dim k = Praxis.Laufend()
+        Dim entfernt = False
+        Praxis.UI(Sub()
+                      AddHandler k.icon_app_tray.Disposed, Sub() entfernt = True
+                      k.BeendenToolStripMenuItem.PerformClick()
+                  End Sub)
+
+        Assert.True(Praxis.UI(Function() k.IsDisposed))
+        Assert.True(entfernt)
+    End Sub
+
+    <Fact>
     Public Sub CheckPostgresFälltAufCF2012ZurückUndMeldetEinenFehlendenServer()
         Dim k = Praxis.Laufend()
         Try
