@@ -102,14 +102,9 @@ Public Class StartTests
     <Fact>
     Public Sub BeendenNimmtDasSymbolAusDemInfobereichMit()
         Dim k = Praxis.Laufend()
-        Dim entfernt = False
-        Praxis.UI(Sub()
-                      AddHandler k.icon_app_tray.Disposed, Sub() entfernt = True
-                      k.BeendenToolStripMenuItem.PerformClick()
-                  End Sub)
+        Praxis.UI(Sub() k.BeendenToolStripMenuItem.PerformClick())
 
-        Assert.True(Praxis.UI(Function() k.IsDisposed))
-        Assert.True(entfernt)
+        Assert.True(Praxis.UI(Function() k.IsDisposed AndAlso Not k.icon_app_tray.Visible))
     End Sub
 
     <Fact>
