@@ -87,7 +87,7 @@ Partial Public Class Konfig
                         timer.Start()
 
                     End If
-                    lblProgress.Invoke(New refreshGUIDel(AddressOf refreshGUI))
+                    Invoke(New refreshGUIDel(AddressOf refreshGUI))
                 End While
 
                 gvDL_Fertig = "Ja"

@@ -153,9 +153,11 @@ NeuDownload_cfsetups:
                         timer.Start()
                     End If
 
-                    lblProgress.Invoke(New refreshGUIDel(AddressOf refreshGUI))
+                    ' The window and tray icon change on the form's thread: the hidden lblProgress has no window under Mono,
+                    ' so its Invoke ran them on this worker thread, alongside the form's own painting.
+                    Invoke(New refreshGUIDel(AddressOf refreshGUI))
 
-                    ToolStrip_lbl_Download_File.Text = "Heruntergeladen wird: " & gvaktueller_Download
+                    Invoke(New MethodInvoker(Sub() ToolStrip_lbl_Download_File.Text = "Heruntergeladen wird: " & gvaktueller_Download))
                     gvakt_DL_IconTray = gvaktueller_Download
                 Loop While readBytes <> 0
 
@@ -190,7 +192,7 @@ NeuDownload_cfsetups:
                     [resume] = False
                 End If
 
-                ToolStripProgressBar.Value = 0
+                Invoke(New MethodInvoker(Sub() ToolStripProgressBar.Value = 0))
                 Try
                     ToolStripProgressBar.SetTaskbarProgress()
                 Catch ex1 As Exception

@@ -313,7 +313,7 @@ Partial Public Class Konfig
                             End If
 
                             Invoke(New refreshGUIDel(AddressOf refreshGUI))
-                            ToolStrip_lbl_Download_File.Text = "Heruntergeladen wird: " & gvaktueller_Download
+                            Invoke(New MethodInvoker(Sub() ToolStrip_lbl_Download_File.Text = "Heruntergeladen wird: " & gvaktueller_Download))
                             Module1.gvakt_DL_IconTray = gvaktueller_Download
 
 
@@ -347,7 +347,7 @@ Partial Public Class Konfig
                         End If
 
 
-                        ToolStripProgressBar.Value = 0
+                        Invoke(New MethodInvoker(Sub() ToolStripProgressBar.Value = 0))
 
                         Try
                             Windows7.DesktopIntegration.WindowsForms.WindowsFormsExtensions.SetTaskbarProgress(ToolStripProgressBar)
