@@ -184,15 +184,19 @@ Partial Module Module1
     Function GetAllProcs() As Boolean
         Dim currentProc As Process = Process.GetCurrentProcess
         For Each p As Process In Process.GetProcesses()
-            If p.ProcessName = "GarnoLin" Then
-                If p.Id.ToString <> currentProc.Id.ToString Then
-                    Startfenster.Visible = False
-                    MsgBox("Das Programm ist bereits gestartet!" & vbCr & vbCr & _
-                           "Bitte schauen Sie in der Taskleiste bei den gestarteten Programmen nach..." & vbCr & _
-                           "(unten rechts bei der Uhrzeit)", vbMsgBoxSetForeground, "Hinweis")
-                    Return True
+            ' Under Mono the name of a process that has ended since the list was taken can no longer be read: it is skipped.
+            Try
+                If p.ProcessName = "GarnoLin" Then
+                    If p.Id.ToString <> currentProc.Id.ToString Then
+                        Startfenster.Visible = False
+                        MsgBox("Das Programm ist bereits gestartet!" & vbCr & vbCr & _
+                               "Bitte schauen Sie in der Taskleiste bei den gestarteten Programmen nach..." & vbCr & _
+                               "(unten rechts bei der Uhrzeit)", vbMsgBoxSetForeground, "Hinweis")
+                        Return True
+                    End If
                 End If
-            End If
+            Catch ex As InvalidOperationException
+            End Try
         Next
         Return False
 
