@@ -155,9 +155,10 @@ NeuDownload_cfsetups:
 
                     ' The window and tray icon change on the form's thread: the hidden lblProgress has no window under Mono,
                     ' so its Invoke ran them on this worker thread, alongside the form's own painting.
-                    Invoke(New refreshGUIDel(AddressOf refreshGUI))
-
-                    Invoke(New MethodInvoker(Sub() ToolStrip_lbl_Download_File.Text = "Heruntergeladen wird: " & gvaktueller_Download))
+                    Invoke(New MethodInvoker(Sub()
+                                                 refreshGUI()
+                                                 ToolStrip_lbl_Download_File.Text = "Heruntergeladen wird: " & gvaktueller_Download
+                                             End Sub))
                     gvakt_DL_IconTray = gvaktueller_Download
                 Loop While readBytes <> 0
 

@@ -312,8 +312,10 @@ Partial Public Class Konfig
                                 timer.Start()
                             End If
 
-                            Invoke(New refreshGUIDel(AddressOf refreshGUI))
-                            Invoke(New MethodInvoker(Sub() ToolStrip_lbl_Download_File.Text = "Heruntergeladen wird: " & gvaktueller_Download))
+                            Invoke(New MethodInvoker(Sub()
+                                                         refreshGUI()
+                                                         ToolStrip_lbl_Download_File.Text = "Heruntergeladen wird: " & gvaktueller_Download
+                                                     End Sub))
                             Module1.gvakt_DL_IconTray = gvaktueller_Download
 
 
