@@ -32,11 +32,11 @@ Partial Public Class Konfig
         Startfenster.Close()
         Einstellungen_speichern()
 
-        ' Cleanup runs whether or not the settings writes succeeded.
+        ' Aufräumen, auch wenn das Speichern der Einstellungen fehlschlug.
         DownloadDateien_loeschen(30)
         LOGs_loeschen(30)
-        ' These library files are removed from the program folder on every close that gets past
-        ' the check above.
+        ' Diese Bibliotheken werden bei jedem Schließen, das die Prüfung oben passiert, aus dem
+        ' Programmordner gelöscht.
         If IO.File.Exists(String.Concat(Application.StartupPath, "\Mono.Security.dll")) Then
             IO.File.Delete(String.Concat(Application.StartupPath, "\Mono.Security.dll"))
         End If
@@ -47,8 +47,8 @@ Partial Public Class Konfig
             IO.File.Delete(String.Concat(Application.StartupPath, "\Npgsql221.dll"))
         End If
 
-        ' The end line and separator are written last, so they appear in the log only for closes
-        ' that were not cancelled.
+        ' Endzeile und Trennlinie zuletzt, damit sie nur bei nicht abgebrochenem Schließen im Log
+        ' stehen.
         gvfs = File.AppendText(gvLogDateiname)
         gvfs.WriteLine(Now & "   Konfig_FormClosing: Programm beendet")
         gvfs.WriteLine("-------------------------------------------------------------------------------")
@@ -56,8 +56,8 @@ Partial Public Class Konfig
     End Sub
 
     ''' <summary>
-    ''' Writes the settings to GarnoLin.ini, the file that Konfig_Load and Check_Postgres read;
-    ''' on closing and from cmd_save_settings.
+    ''' Schreibt die Einstellungen in GarnoLin.ini, die Konfig_Load und Check_Postgres lesen;
+    ''' beim Schließen und über cmd_save_settings.
     ''' </summary>
     Private Sub Einstellungen_speichern()
         ' The Exists check below still guards the server write if the folder is missing.

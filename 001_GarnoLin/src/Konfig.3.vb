@@ -433,8 +433,8 @@ Partial Public Class Konfig
             If Command() = "" Then
                 btn_collapse_Click2(sender, Nothing)
             Else
-                ' Minimised once the window is shown: Mono cannot show a window that starts
-                ' minimised.
+                ' Erst nach dem Anzeigen minimieren: Mono kann kein Fenster zeigen, das minimiert
+                ' startet.
                 Me.BeginInvoke(Sub() Me.WindowState = FormWindowState.Minimized)
             End If
         End If

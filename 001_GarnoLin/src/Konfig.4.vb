@@ -11,12 +11,12 @@ Partial Public Class Konfig
     ''' Everytime the window size changes, this method is called.
     ''' </summary>
     Private Sub Konfig_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
-        ' Not while a hidden window is shown again: Mono shows it minimized first, before the
-        ' Normal state set by Restore takes effect.
+        ' Nicht, während ein verborgenes Fenster wieder gezeigt wird: Mono zeigt es erst minimiert,
+        ' bevor der von Wiederherstellen gesetzte Zustand Normal greift.
         If Me.WindowState = FormWindowState.Minimized And Not wirdGezeigt Then
-            ' Hidden, the window is in no taskbar. ShowInTaskbar is left alone: Mono builds the
-            ' window anew when it changes, raises Load again and loses the minimized state, which
-            ' tells the rest of the program that it runs in the tray.
+            ' Verborgen steht das Fenster in keiner Taskleiste. ShowInTaskbar bleibt: ändert es sich,
+            ' baut Mono das Fenster neu, löst Load erneut aus und verliert den Zustand Minimiert,
+            ' an dem das übrige Programm erkennt, dass es im Infobereich läuft.
             Me.Hide()
         End If
     End Sub

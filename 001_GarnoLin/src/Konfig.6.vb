@@ -172,8 +172,8 @@ Partial Public Class Konfig
             If worker_wait.IsBusy Then
                 worker_wait.CancelAsync()
                 worker_wait.Dispose()
-                ' Mono raises no Disposed for a BackgroundWorker, and until the wait dialog's thread
-                ' has ended it, the modal dialog keeps this window disabled, which does not close.
+                ' Mono löst bei einem BackgroundWorker kein Disposed aus. Bis der Thread des Wartefensters
+                ' den modalen Dialog beendet hat, sperrt er dieses Fenster, und es schließt sich nicht.
                 worker_wait_Disposed(worker_wait, EventArgs.Empty)
                 Do While worker_wait.IsBusy
                     Application.DoEvents()

@@ -30,7 +30,7 @@ Partial Public Class Konfig
     End Sub
 
     ''' <summary>
-    ''' Shows the settings panel, as btn_expand_Click1 shows the details panel.
+    ''' Zeigt die Einstellungen, wie btn_expand_Click1 die Details zeigt.
     ''' </summary>
     Public Sub btn_expand_Click2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_expand2.Click
         Panel_settings.Visible = True
@@ -78,7 +78,7 @@ Partial Public Class Konfig
     End Sub
 
     ''' <summary>
-    ''' Counts the seconds to the next automatic check down, once a second.
+    ''' Zählt jede Sekunde die Sekunden bis zur nächsten automatischen Prüfung herunter.
     ''' </summary>
     Private Sub Timer_next_check_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer_next_check.Tick
         If gvNextCheckIn > 0 Then gvNextCheckIn -= 1
@@ -120,7 +120,7 @@ Partial Public Class Konfig
         End Try
 
         Dim Pdffileopen As New ProcessStartInfo
-        ' FileName is taken as one file name, spaces included; it needs no quotes.
+        ' FileName gilt samt Leerzeichen als ein Dateiname und braucht keine Anführungszeichen.
         Pdffileopen.FileName = Application.StartupPath & "\" & "SumatraPDF.exe"
         ' Quotes keep a startup path that contains spaces as one argument.
         Pdffileopen.Arguments = Chr(34) & Application.StartupPath & "\" & "Hilfe.pdf" & Chr(34)

@@ -153,8 +153,8 @@ NeuDownload_cfsetups:
                         timer.Start()
                     End If
 
-                    ' The window and tray icon change on the form's thread: the hidden lblProgress has no window under Mono,
-                    ' so its Invoke ran them on this worker thread, alongside the form's own painting.
+                    ' Fenster und Symbol ändern sich im Thread des Formulars: das verborgene lblProgress hat unter Mono
+                    ' kein Fenster, sein Invoke lief daher in diesem Thread, neben dem Zeichnen des Formulars.
                     Invoke(New MethodInvoker(Sub()
                                                  refreshGUI()
                                                  ToolStrip_lbl_Download_File.Text = "Heruntergeladen wird: " & gvaktueller_Download

@@ -148,9 +148,8 @@ Partial Public Class Konfig
         ' The Finally makes sure the base form is disposed even if disposing the components
         ' throws.
         Try
-            ' Mono's NotifyIcon does not join the components container. Left in the tray, its
-            ' finalizer waits at exit for a message of the tray window that never comes, and the
-            ' program does not end.
+            ' Monos NotifyIcon gehört nicht zu components. Bleibt es im Infobereich, wartet sein
+            ' Finalizer beim Beenden auf eine Nachricht, die nie kommt, und das Programm endet nicht.
             If disposing Then icon_app_tray.Visible = False
             ' components is Nothing when the designer created no components that need it, so it is
             ' checked before disposing.

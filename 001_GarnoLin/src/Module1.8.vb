@@ -184,7 +184,7 @@ Partial Module Module1
     Function GetAllProcs() As Boolean
         Dim currentProc As Process = Process.GetCurrentProcess
         For Each p As Process In Process.GetProcesses()
-            ' Under Mono the name of a process that has ended since the list was taken can no longer be read: it is skipped.
+            ' Unter Mono ist der Name eines seit dem Auslesen der Liste beendeten Prozesses nicht mehr lesbar: er wird übersprungen.
             Try
                 If p.ProcessName = "GarnoLin" Then
                     If p.Id.ToString <> currentProc.Id.ToString Then
