@@ -205,7 +205,8 @@ Public Class DownloadTests
             Dim batch = File.ReadAllText(Praxis.Root & "/temp/GarnoLinUpdater.bat")
             Assert.Contains("Unzip.exe -o """ & zip & """ -d """ & Application.StartupPath & """", batch)
             Assert.True(File.Exists(Praxis.Root & "/windir/system32/Unzip.exe"))
-            Assert.True(Praxis.Warten(Function() File.Exists(Praxis.Root & "/temp/cmd.log")))
+            Assert.True(Praxis.Warten(Function() File.Exists(Praxis.Root & "/temp/cmd.log") AndAlso
+                                          File.ReadAllText(Praxis.Root & "/temp/cmd.log").Contains("GarnoLinUpdater.bat")))
             Assert.Contains("GarnoLinUpdater.bat", File.ReadAllText(Praxis.Root & "/temp/cmd.log"))
             Return batch
         Finally
