@@ -12,8 +12,8 @@ Public Class HinweisVirenschutz
         pro.FileName = System.Windows.Forms.Application.StartupPath & "\SumatraPDF.exe"
         pro.Arguments = """" & System.Windows.Forms.Application.StartupPath & "\" & "Deaktivierung_Virenschutz.pdf" & """"
         pro.WindowStyle = ProcessWindowStyle.Normal
-        ' Wartet, bis der Betrachter beendet ist; so lange reagiert dieser Dialog nicht. Der Pfad
-        ' des Dokuments steht in Anführungszeichen, damit Leerzeichen erhalten bleiben.
+        ' Blocks until the viewer exits, so this dialog stays unresponsive meanwhile. The
+        ' document path is quoted so spaces in it survive.
         Process.Start(pro).WaitForExit()
     End Sub
 

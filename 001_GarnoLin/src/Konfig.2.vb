@@ -32,11 +32,11 @@ Partial Public Class Konfig
         Startfenster.Close()
         Einstellungen_speichern()
 
-        ' Aufräumen, auch wenn das Speichern der Einstellungen fehlschlug.
+        ' Cleanup runs whether or not the settings writes succeeded.
         DownloadDateien_loeschen(30)
         LOGs_loeschen(30)
-        ' Diese Bibliotheken werden bei jedem Schließen, das die Prüfung oben passiert, aus dem
-        ' Programmordner gelöscht.
+        ' These library files are removed from the program folder on every close that gets past
+        ' the check above.
         If IO.File.Exists(String.Concat(Application.StartupPath, "\Mono.Security.dll")) Then
             IO.File.Delete(String.Concat(Application.StartupPath, "\Mono.Security.dll"))
         End If
@@ -47,8 +47,8 @@ Partial Public Class Konfig
             IO.File.Delete(String.Concat(Application.StartupPath, "\Npgsql221.dll"))
         End If
 
-        ' Endzeile und Trennlinie zuletzt, damit sie nur bei nicht abgebrochenem Schließen im Log
-        ' stehen.
+        ' The end line and separator are written last, so they appear in the log only for closes
+        ' that were not cancelled.
         gvfs = File.AppendText(gvLogDateiname)
         gvfs.WriteLine(Now & "   Konfig_FormClosing: Programm beendet")
         gvfs.WriteLine("-------------------------------------------------------------------------------")

@@ -493,10 +493,10 @@ Partial Module Module1
         Try
             Dim basis As String = Path.GetFullPath(ordner & "\").TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
             Dim ziel As String = Path.GetFullPath(ordner & "\" & datei)
-            ' Nur echt darin: der Ordner selbst oder ein leerer Name gibt False. Da basis mit genau
-            ' einem Trennzeichen endet, passt "C:\Setups2\a.exe" nicht zu "C:\Setups".
-            ' GetFullPath liefert das Trennzeichen des Systems ("/" unter Mono mit MONO_IOMAP).
-            ' Unterordner wie "sub\a.exe" zählen als darin.
+            ' Strictly inside only: the folder itself or an empty name gives False. Ending basis
+            ' with exactly one separator stops "C:\Setups2\a.exe" from matching "C:\Setups".
+            ' GetFullPath gives the system's separator ("/" under Mono with MONO_IOMAP).
+            ' Subfolders such as "sub\a.exe" count as inside.
             Return ziel.StartsWith(basis, StringComparison.OrdinalIgnoreCase) AndAlso ziel.Length > basis.Length
         Catch ex As Exception
             ' Any path error, such as invalid characters, returns False, so the caller keeps the
