@@ -56,7 +56,7 @@ Partial Public Class Konfig
                 While True
                     readBytes = bis.Read(buffer, 0, buffer.Length)
                     If readBytes = 0 Then 'What happens when the file has been downloaded?
-                        ToolStripProgressBar.Value = 0
+                        Invoke(New MethodInvoker(Sub() ToolStripProgressBar.Value = 0))
                         Try
                             Windows7.DesktopIntegration.WindowsForms.WindowsFormsExtensions.SetTaskbarProgress(ToolStripProgressBar)
                         Catch ex As Exception
