@@ -32,6 +32,7 @@ Public Class Kein_Update
 
     Private Sub cmd_Close_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_Close.Click
 
+        Timer_einblenden.Enabled = False
         Timer_ausblenden.Enabled = True
 
     End Sub
@@ -42,7 +43,7 @@ Public Class Kein_Update
         Me.Top = My.Computer.Screen.WorkingArea.Height + 50
         Timer_einblenden.Enabled = True
 
-        abrunden(cmd_Close, 0, 0, 152, 42, 10) 'Hier können Sie genau so Ihre Buttons abrunden
+        abrunden(cmd_Close, 0, 0, 152, 45, 10) 'Hier können Sie genau so Ihre Buttons abrunden
         abrunden(cmd_Details, 0, 0, 152, 45, 10) 'Hier können Sie genau so Ihre Buttons abrunden
         abrunden(PictureBox1, 0, 0, 233, 50, 10) 'Hier können Sie genau so Ihre Buttons abrunden
         abrunden(Me, 0, 0, 365, 260, 10) 'Hier können Sie genau so Ihre Buttons abrunden
@@ -60,6 +61,7 @@ Public Class Kein_Update
         Konfig.WindowState = FormWindowState.Normal
         Konfig.ShowInTaskbar = True
         Konfig.Visible = True
+        Timer_einblenden.Enabled = False
         Timer_ausblenden.Enabled = True
 
     End Sub

@@ -4,7 +4,7 @@ Public Class KeineProgramme
         ' Starts 50 px below the working area so the notice is hidden before sliding up.
         Me.Top = My.Computer.Screen.WorkingArea.Height + 50
         Timer_einblenden.Enabled = True
-        abrunden(cmd_Close, 0, 0, 152, 42, 10)
+        abrunden(cmd_Close, 0, 0, 152, 45, 10)
         abrunden(cmd_Details, 0, 0, 152, 45, 10)
         abrunden(PictureBox1, 0, 0, 233, 50, 10)
         abrunden(Me, 0, 0, 365, 260, 10)
@@ -43,12 +43,14 @@ Public Class KeineProgramme
         Konfig.WindowState = FormWindowState.Normal
         Konfig.ShowInTaskbar = True
         Konfig.Visible = True
+        Timer_einblenden.Enabled = False
         Timer_ausblenden.Enabled = True
 
     End Sub
 
     Private Sub cmd_Close_Click(sender As Object, e As EventArgs) Handles cmd_Close.Click
         ' The form closes itself when off screen.
+        Timer_einblenden.Enabled = False
         Timer_ausblenden.Enabled = True
     End Sub
 

@@ -31,6 +31,7 @@ Public Class Update
 
     Private Sub cmd_Close_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_Close.Click
 
+        Timer_einblenden.Enabled = False
         Timer_ausblenden.Enabled = True
 
     End Sub
@@ -40,6 +41,7 @@ Public Class Update
         Konfig.WindowState = FormWindowState.Normal
         Konfig.ShowInTaskbar = True
         Konfig.Visible = True
+        Timer_einblenden.Enabled = False
         Timer_ausblenden.Enabled = True
 
     End Sub
@@ -61,6 +63,7 @@ Public Class Update
 
     Private Sub cmd_Download_Click(sender As Object, e As EventArgs) Handles cmd_Download.Click
 
+        Timer_einblenden.Enabled = False
         Timer_ausblenden.Enabled = True
         Konfig.cmd_Download_Click(Konfig, Nothing)
 

@@ -5,12 +5,14 @@ Public Class Verbindungsfehler
         Konfig.WindowState = FormWindowState.Normal
         Konfig.ShowInTaskbar = True
         Konfig.Visible = True
+        Timer_einblenden.Enabled = False
         Timer_ausblenden.Enabled = True
 
     End Sub
 
     Private Sub cmd_Close_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_Close.Click
 
+        Timer_einblenden.Enabled = False
         Timer_ausblenden.Enabled = True
 
     End Sub

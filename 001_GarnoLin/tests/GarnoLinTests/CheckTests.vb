@@ -188,6 +188,21 @@ Public Class CheckTests
     End Sub
 
     <Fact>
+    Public Sub HinweiseHörenBeimSchließenWährendDesEinblendensAufEinzublenden()
+        Dim einblenden = Function(h As Form) DirectCast(h.GetType().GetProperty("Timer_einblenden", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(h), System.Windows.Forms.Timer).Enabled
+        Dim weiter = Praxis.UI(Function() New Form() {New Global.GarnoLin.Update, New Kein_Update, New Verbindungsfehler, New KeineProgramme}.Where(
+                                   Function(h)
+                                       h.Show()
+                                       DirectCast(h.Controls("cmd_Close"), Button).PerformClick()
+                                       Dim läuft = einblenden(h)
+                                       h.Dispose()
+                                       Return läuft
+                                   End Function).Select(Function(h) h.Name).ToList())
+
+        Assert.Empty(weiter)
+    End Sub
+
+    <Fact>
     Public Sub PraxisIdentWirdInDenDatenbankenAngelegtUndGeändert()
         Dim k = Praxis.Laufend()
         Dim ids = Function() Praxis.UI(Function() {gvExpressDB, gvDVDB, gvEADB}.Select(Function(db)
