@@ -57,7 +57,7 @@ Partial Module Module1
                 If RowArr(Spalte_DeleteFileOnServer) = "x" Then
                     ' The file name comes from the server record, so it is only deleted when it
                     ' resolves to a path inside a2. Rows flagged "x" are never added to the table.
-                    If LiegtImOrdner(a2, RowArr(Spalte_Datei)) AndAlso File.Exists(a2 & "\" & RowArr(Spalte_Datei)) Then
+                    If a2 <> "" AndAlso LiegtImOrdner(a2, RowArr(Spalte_Datei)) AndAlso File.Exists(a2 & "\" & RowArr(Spalte_Datei)) Then
                         Try
                             File.Delete(a2 & "\" & RowArr(Spalte_Datei))
                             ' The log file is opened and closed for each message, so gvfs never
@@ -169,13 +169,13 @@ Partial Module Module1
                                 gvDR.Item("Link") = a2(j)
                                 gvDR.Item("File") = gvDL_Verz & "\Express\Rundschreiben-ZA".TrimEnd("\") & Module1.GetFileNameFromURL(a2(j))
                                 gvDT_Downloads.Rows.Add(gvDR)
-                            ElseIf InStr(UCase(Module1.GetFileNameFromURL(a2(j))), "OE", CompareMethod.Text) <> 0 And InStr(UCase(Module1.GetFileNameFromURL(a2(j))), "Anschreiben", CompareMethod.Text) <> 0 And gvsql_ex_variante = "oex" Or gvsql_ex_variante = "mex" Then
+                            ElseIf InStr(UCase(Module1.GetFileNameFromURL(a2(j))), "OE", CompareMethod.Text) <> 0 And InStr(UCase(Module1.GetFileNameFromURL(a2(j))), "Anschreiben", CompareMethod.Text) <> 0 And (gvsql_ex_variante = "oex" Or gvsql_ex_variante = "mex") Then
                                 gvDR = gvDT_Downloads.NewRow()
                                 gvDR.Item("Programm") = "Express"
                                 gvDR.Item("Link") = a2(j)
                                 gvDR.Item("File") = gvDL_Verz & "\Express".TrimEnd("\") & Module1.GetFileNameFromURL(a2(j))
                                 gvDT_Downloads.Rows.Add(gvDR)
-                            ElseIf InStr(UCase(Module1.GetFileNameFromURL(a2(j))), "DE", CompareMethod.Text) <> 0 And InStr(UCase(Module1.GetFileNameFromURL(a2(j))), "Anschreiben", CompareMethod.Text) <> 0 And gvsql_ex_variante = "dex" Or gvsql_ex_variante = "mex" Then
+                            ElseIf InStr(UCase(Module1.GetFileNameFromURL(a2(j))), "DE", CompareMethod.Text) <> 0 And InStr(UCase(Module1.GetFileNameFromURL(a2(j))), "Anschreiben", CompareMethod.Text) <> 0 And (gvsql_ex_variante = "dex" Or gvsql_ex_variante = "mex") Then
                                 gvDR = gvDT_Downloads.NewRow()
                                 gvDR.Item("Programm") = "Express"
                                 gvDR.Item("Link") = a2(j)

@@ -146,6 +146,16 @@ Public Class DownloadTests
         Assert.Equal(FileLen(UpdateServer.Daten & "/files/cfsetups/CFSetupHelper.exe"), FileLen(tools & "/CFSetupHelper.exe"))
         Assert.Equal(zeit, File.GetLastWriteTimeUtc(aktuell))
         Assert.False(File.Exists(tools & "/CFAltesTool.exe"))
+
+        ' Eine Zeile zum Löschen, deren Ordner es nicht gibt, löscht nichts im Wurzelordner.
+        Dim wurzel = Path.Combine(Path.GetPathRoot(Environment.CurrentDirectory), "GarnoLinTest.exe")
+        File.WriteAllText(wurzel, "bleibt")
+        Try
+            Praxis.UI(Sub() Splitten_cfsetups("GarnoLinTest.exe???1???https://d/GarnoLinTest.exe???1???\Fehlt???TOOLS???0???x?S?", 0, 1, 2, 3, 4, 5, 6, 7))
+            Assert.True(File.Exists(wurzel))
+        Finally
+            File.Delete(wurzel)
+        End Try
     End Sub
 
     <Fact>
