@@ -68,7 +68,7 @@ Partial Module Module1
                                           "Update(s) installieren?", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             End If
 
-            If msg_res <> vbNo Then
+            If msg_res <> CStr(vbNo) Then
                 Dim hinweisVS As HinweisVirenschutz
                 If Ordner = "Express" Then
                     hinweisVS = New HinweisVirenschutz("Express")
@@ -101,7 +101,7 @@ Partial Module Module1
                                     Do Until System.IO.File.Exists(fi.FullName) = False
                                         Try
                                             System.Threading.Thread.Sleep(50)
-                                            My.Computer.FileSystem.RenameFile(fi.FullName, fi.Name & ".installiert")
+                                            My.Computer.FileSystem.MoveFile(fi.FullName, fi.FullName & ".installiert", True)
                                         Catch ex As Exception
 
                                         End Try
@@ -117,7 +117,7 @@ Partial Module Module1
                                     Do Until System.IO.File.Exists(fi.FullName) = False
                                         Try
                                             System.Threading.Thread.Sleep(50)
-                                            My.Computer.FileSystem.RenameFile(fi.FullName, fi.Name & ".installiert")
+                                            My.Computer.FileSystem.MoveFile(fi.FullName, fi.FullName & ".installiert", True)
                                         Catch ex As Exception
 
                                         End Try
@@ -133,7 +133,7 @@ Partial Module Module1
                                     Do Until System.IO.File.Exists(fi.FullName) = False
                                         Try
                                             System.Threading.Thread.Sleep(50)
-                                            My.Computer.FileSystem.RenameFile(fi.FullName, fi.Name & ".installiert")
+                                            My.Computer.FileSystem.MoveFile(fi.FullName, fi.FullName & ".installiert", True)
                                         Catch ex As Exception
 
                                         End Try
@@ -149,7 +149,7 @@ Partial Module Module1
                                     Do Until System.IO.File.Exists(fi.FullName) = False
                                         Try
                                             System.Threading.Thread.Sleep(50)
-                                            My.Computer.FileSystem.RenameFile(fi.FullName, fi.Name & ".installiert")
+                                            My.Computer.FileSystem.MoveFile(fi.FullName, fi.FullName & ".installiert", True)
                                         Catch ex As Exception
 
                                         End Try
@@ -165,7 +165,7 @@ Partial Module Module1
                                     Do Until System.IO.File.Exists(fi.FullName) = False
                                         Try
                                             System.Threading.Thread.Sleep(50)
-                                            My.Computer.FileSystem.RenameFile(fi.FullName, fi.Name & ".installiert")
+                                            My.Computer.FileSystem.MoveFile(fi.FullName, fi.FullName & ".installiert", True)
                                         Catch ex As Exception
 
                                         End Try
@@ -326,6 +326,7 @@ Partial Module Module1
                     gvfs = File.AppendText(gvLogDateiname)
                     gvfs.WriteLine(Now & "   Check_cfsetups: Verbindung zur MySQL-DB verweigert (letzter Versuch)")
                     gvfs.Close()
+                    gvNewCfsetupsAvailable = False
 
                     Exit Function
 

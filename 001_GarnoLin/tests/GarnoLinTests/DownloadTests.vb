@@ -165,6 +165,8 @@ Public Class DownloadTests
         Praxis.Antworten(DialogResult.Yes, DialogResult.OK)
         Klicken(k, "Check", " dental/ortho Express")
         Dim installer = Updates & "/Express/Express_Update_6.3.0.exe"
+        ' Von einer früheren Installation
+        File.WriteAllText(installer & ".installiert", "alt")
 
         gvIsServer = False
         Praxis.Antworten(DialogResult.OK)
@@ -180,6 +182,12 @@ Public Class DownloadTests
         Assert.Equal("6.3.0", gvEXVersion)
         Assert.False(File.Exists(installer))
         Assert.True(File.Exists(installer & ".installiert"))
+
+        ' Ein anderer Ordner: ohne Frage gleich der Hinweis
+        Directory.CreateDirectory(Updates & "/Sonst")
+        Praxis.Antworten(DialogResult.Cancel)
+        Praxis.UI(Sub() Check_inst_files("Sonst", 0, "install"))
+        Assert.Equal("HinweisVirenschutz", Praxis.Meldungen.Last())
     End Sub
 
     <Fact>
