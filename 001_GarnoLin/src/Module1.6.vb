@@ -169,7 +169,7 @@ Partial Module Module1
     ''' <summary>
     ''' For EX, DV and EA, creates schema praxisident and table customer in that product's database
     ''' and inserts gvPraxis_ID. A block runs only when the product is installed, its schema flag is
-    ''' False and a practice ID is set.
+    ''' False and a practice ID is set. Returns False when a step failed.
     ''' </summary>
     Public Function Create_cf_praxisident() As Boolean
         Dim conn As New NpgsqlConnection()
@@ -177,6 +177,7 @@ Partial Module Module1
         Dim ds As New DataSet
         Dim da As Data.Common.DbDataAdapter
         Dim constr As String
+        Create_cf_praxisident = True
 
         If (gvEX_installed = True) And (gvSchema_Ex_existiert = False) And (gvPraxis_ID <> "") Then
 
@@ -204,12 +205,13 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Schema '" & gvExpressDB & ".praxisident' angelegt")
                 gvfs.Close()
             Catch ex As Exception
+                Create_cf_praxisident = False
                 gvfs = System.IO.File.AppendText(gvLogDateiname)
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Schema '" & gvExpressDB & ".praxisident' konnte nicht angelegt werden")
                 gvfs.Close()
                 conn.Close()
-                ' The empty branches mean "carry on". This failure returns False only when neither
-                ' DV nor EA is installed. Otherwise the table step below still runs, for instance
+                ' The empty branches mean "carry on". This failure ends the function only when
+                ' neither DV nor EA is installed. Otherwise the table step below still runs, for instance
                 ' when the schema already existed.
                 If gvDV_installed = True Then
                 ElseIf gvEA_installed = True Then
@@ -265,6 +267,7 @@ Partial Module Module1
                 conn.Close()
 
             Catch ex As Exception
+                Create_cf_praxisident = False
                 gvfs = System.IO.File.AppendText(gvLogDateiname)
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Tabelle 'customer' konnte nicht angelegt oder Praxis-ID eingefügt werden")
                 gvfs.Close()
@@ -302,6 +305,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Schema '" & gvDVDB & ".praxisident' angelegt")
                 gvfs.Close()
             Catch ex As Exception
+                Create_cf_praxisident = False
                 gvfs = System.IO.File.AppendText(gvLogDateiname)
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Schema '" & gvDVDB & ".praxisident' konnte nicht angelegt werden")
                 gvfs.Close()
@@ -354,6 +358,7 @@ Partial Module Module1
                 conn.Close()
 
             Catch ex As Exception
+                Create_cf_praxisident = False
                 gvfs = System.IO.File.AppendText(gvLogDateiname)
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Tabelle 'customer' konnte nicht angelegt oder Praxis-ID eingefügt werden")
                 gvfs.Close()
@@ -388,6 +393,7 @@ Partial Module Module1
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Schema '" & gvEADB & ".praxisident' angelegt")
                 gvfs.Close()
             Catch ex As Exception
+                Create_cf_praxisident = False
                 gvfs = System.IO.File.AppendText(gvLogDateiname)
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Schema '" & gvEADB & ".praxisident' konnte nicht angelegt werden")
                 gvfs.Close()
@@ -433,6 +439,7 @@ Partial Module Module1
                 conn.Close()
 
             Catch ex As Exception
+                Create_cf_praxisident = False
                 gvfs = System.IO.File.AppendText(gvLogDateiname)
                 gvfs.WriteLine(Now & "   Create_cf_praxisident: Tabelle 'customer' konnte nicht angelegt oder Praxis-ID eingefügt werden")
                 gvfs.Close()

@@ -43,6 +43,7 @@ Partial Module Module1
         Dim connstring As String
         Dim testds As New DataSet
         sqlcommand = New NpgsqlCommand
+        Delete_cf_praxisident = True
         '02.11.2022
         'Schema Praxisident löschen, wenn SoftM als erste Lizenz in einem Programm von QuaroZo installiert wurde
         'In der PG-DB von Express
@@ -85,6 +86,7 @@ Partial Module Module1
 
             Catch ex As Exception
 
+                Delete_cf_praxisident = False
                 gvfs = File.AppendText(gvLogDateiname)
                 gvfs.WriteLine(Now & "   " & "delete_cf_praxisident: Schema '" & gvExpressDB & ".praxisident' konnte nicht gelöscht werden")
                 gvfs.Close()
@@ -144,6 +146,7 @@ Partial Module Module1
 
             Catch ex As Exception
 
+                Delete_cf_praxisident = False
                 gvfs = File.AppendText(gvLogDateiname)
                 gvfs.WriteLine(Now & "   " & "Delete_cf_praxisident: Schema '" & gvDVDB & ".praxisident' konnte nicht gelöscht werden")
                 gvfs.Close()
@@ -197,6 +200,7 @@ Partial Module Module1
 
             Catch ex As Exception
 
+                Delete_cf_praxisident = False
                 gvfs = File.AppendText(gvLogDateiname)
                 gvfs.WriteLine(Now & "   " & "Delete_cf_praxisident: Schema '" & gvEADB & ".praxisident' konnte nicht gelöscht werden")
                 gvfs.Close()

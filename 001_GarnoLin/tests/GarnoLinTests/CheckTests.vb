@@ -218,7 +218,7 @@ Public Class CheckTests
 
         gvSchema_Ex_existiert = False : gvSchema_DV_existiert = False : gvSchema_EA_existiert = False
         gvPraxis_ID = "100002"
-        Praxis.UI(Sub() Create_cf_praxisident())
+        Assert.True(Praxis.UI(Function() Create_cf_praxisident()))
         Assert.Equal({"100002", "100002", "100002"}, ids())
 
         gvSchema_Ex_existiert = True : gvSchema_DV_existiert = True : gvSchema_EA_existiert = True
