@@ -14,7 +14,7 @@ Partial Public Class Konfig
         Dim gvtxt_akt_check_max As Integer = 10
 
 
-        If txt_std_check.Text = "" Then txt_std_check.Text = gvtxt_akt_check_min
+        If Not IsNumeric(txt_std_check.Text) Then txt_std_check.Text = gvtxt_akt_check_min
         If CDbl(txt_std_check.Text) < gvtxt_akt_check_min Then txt_std_check.Text = gvtxt_akt_check_min
         If CDbl(txt_std_check.Text) > gvtxt_akt_check_max Then txt_std_check.Text = gvtxt_akt_check_max
 

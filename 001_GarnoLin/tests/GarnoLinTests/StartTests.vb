@@ -74,6 +74,7 @@ Public Class StartTests
     <InlineData("1", "3")>
     <InlineData("", "3")>
     <InlineData("5", "5")>
+    <InlineData("drei", "3")>
     Public Sub StundenFeldBleibtZwischenDreiUndZehn(eingabe As String, erwartet As String)
         Dim k = Praxis.Laufend()
         Dim verlassen = GetType(Control).GetMethod("OnLostFocus", BindingFlags.NonPublic Or BindingFlags.Instance)
