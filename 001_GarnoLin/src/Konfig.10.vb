@@ -98,7 +98,7 @@ Partial Public Class Konfig
                 readBytes = 0
                 Me.curBytes = 0
                 Me.totBytes = 0
-                ToolStripProgressBar.Visible = False
+                Invoke(New MethodInvoker(Sub() ToolStripProgressBar.Visible = False))
                 TestDownloadWorker.CancelAsync()
                 TestDownloadWorker.Dispose()
 
@@ -106,6 +106,11 @@ Partial Public Class Konfig
 
                 MessageBox.Show("Fehler beim manuellen Download: " & ex.Message, "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 gvDL_Fertig = "Nein"
+                Try
+                    fos.Close()
+                Catch ex1 As Exception
+                End Try
+                curBytes = 0
 
             End Try
         End If

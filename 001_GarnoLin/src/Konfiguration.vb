@@ -395,6 +395,12 @@ Partial Public Class Konfig
                         gvfs.WriteLine(Now & "   doWork: Abbruch Download =" & ex.Message)
                         gvfs.Close()
                         gvDownloadErrorCounter += 1
+                        ' Die Datei wird freigegeben, und die nächste beginnt wieder bei Byte 0.
+                        Try
+                            fos.Close()
+                        Catch ex1 As Exception
+                        End Try
+                        curBytes = 0
 
                     End Try
 
