@@ -70,6 +70,11 @@ Partial Public Class Konfig
                 If worker_wait.IsBusy = True Then
                     worker_wait.CancelAsync()
                     worker_wait.Dispose()
+                    ' Wie in worker_RunWorkerCompleted: erst wenn das Wartefenster zu ist, endet der Worker und startet neu.
+                    worker_wait_Disposed(worker_wait, EventArgs.Empty)
+                    Do While worker_wait.IsBusy
+                        Application.DoEvents()
+                    Loop
                 End If
                 MsgBox("Es muss zuerst die neuste Version vom Download Manager heruntergeladen und installiert werden...", vbInformation, "Update verfügbar")
                 worker_wait.WorkerSupportsCancellation = True

@@ -183,6 +183,7 @@ Partial Public Class Konfig
             bthread.Start()
             gvCloseAllowed = True
             Me.Close()
+            Exit Sub
         End If
 
         If Chk_timer.Checked = True Then

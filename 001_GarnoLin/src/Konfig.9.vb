@@ -334,7 +334,7 @@ Partial Public Class Konfig
 
 
     Private Sub worker_wait_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles worker_wait.DoWork
-        Me.Opacity = 0.75
+        Invoke(New MethodInvoker(Sub() Me.Opacity = 0.75))
         ' This is the center of the form, used to place the wait dialog. With X 200 and Width 600
         ' it is 500.
         XLocationActual = CInt(Location.X + Me.Width / 2)
@@ -345,8 +345,12 @@ Partial Public Class Konfig
 
     Private Sub worker_wait_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles worker_wait.Disposed
         ' Closing the wait dialog here also restores full opacity, which was lowered while the
-        ' dialog was up.
-        Me.lWait.Close()
+        ' dialog was up. Das Wartefenster gehört dem Thread des Workers, der es zeigt: dort schließt es sich.
+        If lWait.InvokeRequired Then
+            lWait.Invoke(New MethodInvoker(AddressOf lWait.Close))
+        Else
+            Me.lWait.Close()
+        End If
         Me.Opacity = 1
     End Sub
 
