@@ -118,8 +118,7 @@ Partial Public Class Konfig
             End While
 
 
-            ' A canceled run sends this cancel report and then also the full or error report
-            ' below, so the server gets two end reports for it.
+            ' A canceled run sends only this cancel report, not the full or error report below.
             If gvUseSSL = True Then
                 ' The dltime fields are not zero-padded, so 3 minutes past 9 is sent as "9:3".
                 MySQL_Zugriff("https://download.updates.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Setups&status=Ende&cancel=X&dltime=" & DateAndTime.Now.Year & "-" & DateAndTime.Now.Month & "-" & DateAndTime.Now.Day & " " & DateAndTime.Now.Hour & ":" & DateAndTime.Now.Minute & ":" & DateAndTime.Now.Second)
@@ -129,13 +128,13 @@ Partial Public Class Konfig
         End If
 
         ' full=X is sent only when no download error was counted, otherwise error=X.
-        If gvDownloadErrorCounter = 0 Then
+        If gvDownload_cfsetups_canceled = False And gvDownloadErrorCounter = 0 Then
             If gvUseSSL = True Then
                 MySQL_Zugriff("https://download.updates.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Setups&status=Ende&full=X&dltime=" & DateAndTime.Now.Year & "-" & DateAndTime.Now.Month & "-" & DateAndTime.Now.Day & " " & DateAndTime.Now.Hour & ":" & DateAndTime.Now.Minute & ":" & DateAndTime.Now.Second)
             Else
                 MySQL_Zugriff("http://download.updates.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Setups&status=Ende&full=X&dltime=" & DateAndTime.Now.Year & "-" & DateAndTime.Now.Month & "-" & DateAndTime.Now.Day & " " & DateAndTime.Now.Hour & ":" & DateAndTime.Now.Minute & ":" & DateAndTime.Now.Second)
             End If
-        Else
+        ElseIf gvDownload_cfsetups_canceled = False Then
             If gvUseSSL = True Then
                 MySQL_Zugriff("https://download.updates.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Setups&status=Ende&error=X&dltime=" & DateAndTime.Now.Year & "-" & DateAndTime.Now.Month & "-" & DateAndTime.Now.Day & " " & DateAndTime.Now.Hour & ":" & DateAndTime.Now.Minute & ":" & DateAndTime.Now.Second)
             Else
@@ -362,9 +361,12 @@ Partial Public Class Konfig
         If Link = "" Then Exit Sub
 
         ' The link must be an absolute URL. WebRequest.Create throws for malformed input, and the
-        ' cast fails for schemes other than http and https.
-        Dim Request As HttpWebRequest = CType(WebRequest.Create(Link), HttpWebRequest)
-        Request.Timeout = 60000
+        ' cast fails for schemes other than http and https; IsURLAvail then reports the file as missing.
+        Try
+            Dim Request As HttpWebRequest = CType(WebRequest.Create(Link), HttpWebRequest)
+            Request.Timeout = 60000
+        Catch ex As Exception
+        End Try
 
 
         If IsURLAvail(Link) = False Then
@@ -377,8 +379,9 @@ Partial Public Class Konfig
     End Sub
 
     Private Sub DownloadInternetFileToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DownloadInternetFileToolStripMenuItem.Click
-        ' Cancellation support must be set before the worker starts. RunWorkerAsync throws if the
-        ' worker is still busy.
+        ' Cancellation support must be set before the worker starts. A second click while the
+        ' worker is still busy does nothing.
+        If TestDownloadWorker.IsBusy Then Exit Sub
         TestDownloadWorker.WorkerSupportsCancellation = True
         TestDownloadWorker.RunWorkerAsync()
         ToolStripProgressBar.Visible = True
