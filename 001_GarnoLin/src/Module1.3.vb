@@ -55,6 +55,8 @@ Partial Module Module1
                         End If
                     End If
                 Catch ex As Exception
+                    gvETVersion = "0.0.0.0"
+                    Check_ET = True
                     gvfs = File.AppendText(gvLogDateiname)
                     gvfs.WriteLine(Now & "   Check_ET: eTimer Version konnte nicht ermittelt werden, nehme Version 0.0.0.0")
                     gvfs.Close()

@@ -131,6 +131,8 @@ Module MsiMspFiles
             Dim sb As System.Text.StringBuilder = New System.Text.StringBuilder(bufSize)
 
             Do While MsiViewFetch(CInt(hView), hRecord) <> WINDOWS_MESSAGE_CODES.ERROR_NO_MORE_ITEMS
+                ' Die Funktion setzt bufSize auf die Länge des gelesenen Werts: jeder Wert bekommt wieder den ganzen Puffer.
+                bufSize = sb.Capacity
                 WINCODE = MsiRecordGetString(hRecord, 1, sb, bufSize) '<---change specific to value of the "Property" DB table
 
                 If WINCODE <> WINDOWS_MESSAGE_CODES.ERROR_SUCCESS Then
@@ -141,10 +143,11 @@ Module MsiMspFiles
             For i As Integer = 0 To sb.Length - 1
                 Ret_value = Ret_value & CStr(sb(i))
             Next
-            MsiCloseAllHandles()
             Return Ret_value
         Catch ex As Exception
             Return "Fehler = " & ex.Message
+        Finally
+            MsiCloseAllHandles()
         End Try
     End Function
 
