@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using QuaroZo.Commons.Config;
@@ -24,10 +25,14 @@ namespace QuaroZo.Commons.Tests
     }
 
     [Fact]
-    public void SimpleDataClassIsUnequalToAnotherTypeOrWithANullProperty()
+    public void SimpleDataClassIsUnequalToAnotherTypeAndTakesNullProperties()
     {
       Assert.False(new Point { X = 1, Name = "a" }.Equals("a"));
-      Assert.False(new Point { X = 1 }.Equals(new Point { X = 1 }));
+      var a = new Point { X = 1 };
+      Assert.True(a.Equals(a) && a.Equals(new Point { X = 1 }));
+      Assert.Contains(a, new HashSet<Point> { new Point { X = 1 } });
+      Assert.Equal("X: 1\tName:", a.ToString());
+      Assert.Equal(new[] { "Name" }, a.FindDiffernetProperties(new Point { X = 1, Name = "a" }));
     }
 
     [Theory]

@@ -31,11 +31,10 @@ namespace QuaroZo.Commons
                 var props = this.RetrievePropertyAccessors(castedOther, propNames);
                 for (int i = 0; i < props.Count; i++)
                 {
-                    // A null property value throws here and is caught, so any null property makes
-                    // the objects unequal, even when both sides are null.
+                    // The static Equals takes null values, so two null properties are equal.
                     var value = props[i].GetValue(this, null);
                     var castedOtherValue = props[i].GetValue(other, null);
-                    if (!value.Equals(castedOtherValue))
+                    if (!object.Equals(value, castedOtherValue))
                     {
                         return false;
                     }
@@ -80,8 +79,8 @@ namespace QuaroZo.Commons
             {
                 var value = props[i].GetValue(this, null);
                 // XOR makes the hash independent of property order, and equal values cancel: two
-                // properties both hashing to 5 contribute 0. A null value throws.
-                result = result ^ (value.GetHashCode());
+                // properties both hashing to 5 contribute 0. A null value contributes 0.
+                result = result ^ (value == null ? 0 : value.GetHashCode());
                 
             }
             //Reflection stuffand dynamic is much slower than manual.
@@ -108,7 +107,7 @@ namespace QuaroZo.Commons
             {
                 var value = props[i].GetValue(this, null);
                 // propNames[i] labels props[i], which relies on both lists sharing one order.
-                result += (propNames[i].ToString() + ": " + value.ToString() + separator);
+                result += (propNames[i].ToString() + ": " + value?.ToString() + separator);
 
             }
             //Reflection stuffand dynamic is much slower than manual.
@@ -141,7 +140,7 @@ namespace QuaroZo.Commons
             {
                 var value = props[i].GetValue(this, null);
                 var castedOtherValue = props[i].GetValue(other, null);
-                if (!value.Equals(castedOtherValue))
+                if (!object.Equals(value, castedOtherValue))
                 {
 
                     result.Add(propNames[i]);
