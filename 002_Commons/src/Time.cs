@@ -119,8 +119,8 @@ public class Time : IComparable<Time>, IEquatable<Time>
 	public static bool operator ==(Time first, Time second)
 	{
 		// Equality here goes through CompareTo, so it matches Equals for any two non-null
-		// instances.
-		return first.CompareTo(second) == 0;
+		// instances. Two nulls are equal, and null never equals an instance.
+		return ReferenceEquals(first, null) ? ReferenceEquals(second, null) : first.CompareTo(second) == 0;
 	}
 
 	/// <summary>
@@ -131,7 +131,7 @@ public class Time : IComparable<Time>, IEquatable<Time>
 	/// <returns>Gibt <c>true</c> zurück, wenn beide Objekt nicht identisch sind, ansonsten <c>false</c>.</returns>
 	public static bool operator !=(Time first, Time second)
 	{
-		return first.CompareTo(second) != 0;
+		return ReferenceEquals(first, null) ? !ReferenceEquals(second, null) : first.CompareTo(second) != 0;
 	}
 
 	/// <summary>
@@ -210,8 +210,13 @@ public class Time : IComparable<Time>, IEquatable<Time>
     /// </returns>
     public int CompareTo(Time other)
     {
-        // The hour decides first and the minute only breaks ties. The only results are -1, 0 and
-        // 1.
+        // Any instance follows null. The hour decides first and the minute only breaks ties. The
+        // only results are -1, 0 and 1.
+        if (ReferenceEquals(other, null))
+        {
+            return 1;
+        }
+
         if (this.Hour < other.Hour)
         {
             return -1;

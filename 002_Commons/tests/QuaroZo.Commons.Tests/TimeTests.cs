@@ -16,6 +16,14 @@ namespace QuaroZo.Commons.Tests
       Assert.Equal("07:05", new Time(7, 5).ToString());
     }
 
+    [Fact]
+    public void EqualityOperatorsTakeNull()
+    {
+      Time none = null;
+      Assert.True(none == null && !(none != null));
+      Assert.True(new Time(7, 36) != none && !(new Time(7, 36) == none));
+    }
+
     [Theory]
     [InlineData(-1, 0)]
     [InlineData(24, 0)]
