@@ -179,7 +179,13 @@ public class Time : IComparable<Time>, IEquatable<Time>
     {
         // The result is anchored to the first day of DateTime's range, so any result past midnight
         // rolls into day two and is rejected below. For example, 7:36 plus 322 minutes gives 778
-        // minutes, which is 12:58.
+        // minutes, which is 12:58. A negative count is a subtraction, which SubtractMinutes anchors
+        // to the last day so that a result before midnight is rejected there too.
+        if (minutesToAdd < 0)
+        {
+            return SubtractMinutes(-minutesToAdd);
+        }
+
         DateTime time = new DateTime(1, 1, 1, this.Hour, this.Minute, 0).AddMinutes(minutesToAdd);
         if (time.Year > 1 || time.Month > 1 || time.Day > 1)
         {
