@@ -30,12 +30,16 @@ namespace QuaroZo.Commons
     {
       UTF8Encoding lUTF8Encoding = new UTF8Encoding();
       Byte[] lBuffer;
-      ICryptoTransform lDecryptor = new RijndaelManaged().CreateDecryptor(KEY, INITIALIZING_VECTOR);
-      CryptoStream lCryptoStream = new CryptoStream(new MemoryStream(pEncryptedBytes), lDecryptor, CryptoStreamMode.Read);
-
-      lBuffer = new Byte[pEncryptedBytes.Length];
-      lCryptoStream.Read(lBuffer, 0, lBuffer.Length);
-      lCryptoStream.Close();
+      int lRead = 0, lCount;
+      using (RijndaelManaged lRijndael = new RijndaelManaged())
+      using (ICryptoTransform lDecryptor = lRijndael.CreateDecryptor(KEY, INITIALIZING_VECTOR))
+      using (CryptoStream lCryptoStream = new CryptoStream(new MemoryStream(pEncryptedBytes), lDecryptor, CryptoStreamMode.Read))
+      {
+        lBuffer = new Byte[pEncryptedBytes.Length];
+        // Read may return fewer bytes than asked for, so it is called until the stream ends.
+        while ((lCount = lCryptoStream.Read(lBuffer, lRead, lBuffer.Length - lRead)) > 0)
+          lRead += lCount;
+      }
 
       return lUTF8Encoding.GetString(lBuffer).Replace("\0", String.Empty);
     }
