@@ -34,7 +34,7 @@ namespace QuaroZo.Commons.Config {
         
         public IniFile(string filename) {
             this.FileName = filename;
-            this.m_lines = File.ReadAllLines(filename).ToList();
+            this.m_lines = File.ReadAllLines(filename, Encoding.Default).ToList();
         }
         
         public IniFile(IEnumerable<string> content) {
@@ -44,7 +44,7 @@ namespace QuaroZo.Commons.Config {
         
         /// <summary>
         /// FileName must be set. The content constructor leaves it null. Lines are written in the
-        /// system's ANSI code page.
+        /// system's ANSI code page, the one the file constructor reads them in.
         /// </summary>
         public void Save() {
             File.WriteAllLines(this.FileName, this.m_lines.ToArray(), Encoding.Default);
