@@ -42,6 +42,10 @@ namespace QuaroZo.Commons
       {
         return false;
       }
+      finally
+      {
+        ikey.Close();
+      }
       if (string.IsNullOrEmpty(ExpressPath))
         return false;
 
