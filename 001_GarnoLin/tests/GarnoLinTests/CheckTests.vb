@@ -172,6 +172,17 @@ Public Class CheckTests
     End Sub
 
     <Fact>
+    Public Sub CheckInternetFileMeldetEinenUngültigenLinkAlsFehlend()
+        Dim k = Praxis.Laufend()
+        Praxis.Eingabe = "kein Link"
+        Praxis.Antworten(DialogResult.OK, DialogResult.OK)
+        Praxis.UI(Sub() k.CheckInternetFileToolStripMenuItem.PerformClick())
+        Praxis.Eingabe = Nothing
+
+        Assert.Equal("Die Datei ist nicht vorhanden!", Praxis.Meldungen.Last())
+    End Sub
+
+    <Fact>
     Public Sub SplittenLegtJedenLinkAlsZeileAnUndSortiertDiePdfsNachVariante()
         gvDL_Verz = "X:\U"
         gvDT_Downloads.Clear()

@@ -10,6 +10,8 @@ Public NotInheritable Class Praxis
     Public Shared ReadOnly Sample As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "sample"))
     ''' <summary>Texte der Meldungsfenster, die Antworten() beantwortet hat.</summary>
     Public Shared ReadOnly Meldungen As New List(Of String)
+    ''' <summary>Der Text, den Antworten() in die Eingabefelder eines Fensters schreibt.</summary>
+    Public Shared Eingabe As String
     Private Shared fenster As Control
     Private Shared offen As New Queue(Of DialogResult)
     Private Shared wächter As System.Threading.Timer
@@ -113,6 +115,7 @@ Public NotInheritable Class Praxis
                                           If offen.Count = 0 Then Return
                                           Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                                           Meldungen.Add(If(text Is Nothing, f.Name, CStr(text.GetValue(f))))
+                                          If Eingabe IsNot Nothing Then f.Controls.OfType(Of TextBox)().ToList().ForEach(Sub(t) t.Text = Eingabe)
                                           f.DialogResult = offen.Dequeue()
                                       End SyncLock
                                   Next
