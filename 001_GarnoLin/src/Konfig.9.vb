@@ -344,7 +344,8 @@ Partial Public Class Konfig
 
     Private Sub worker_wait_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles worker_wait.Disposed
         ' Closing the wait dialog here also restores full opacity, which was lowered while the
-        ' dialog was up. Das Wartefenster gehört dem Thread des Workers, der es zeigt: dort schließt es sich.
+        ' dialog was up.
+        ' Das Wartefenster gehört dem Thread des Workers, der es zeigt: dort schließt es sich.
         If lWait.InvokeRequired Then
             lWait.Invoke(New MethodInvoker(AddressOf lWait.Close))
         Else
