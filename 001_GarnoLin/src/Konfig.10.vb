@@ -106,11 +106,7 @@ Partial Public Class Konfig
 
                 MessageBox.Show("Fehler beim manuellen Download: " & ex.Message, "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 gvDL_Fertig = "Nein"
-                Try
-                    fos.Close()
-                Catch ex1 As Exception
-                End Try
-                curBytes = 0
+                Datei_freigeben(fos)
 
             End Try
         End If

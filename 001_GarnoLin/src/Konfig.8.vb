@@ -213,12 +213,7 @@ NeuDownload_cfsetups:
                 gvfs.WriteLine(Now() & "   doWork_cfsetups: Abbruch bei Download =" & ex.Message)
                 gvfs.Close()
                 gvDownloadErrorCounter += 1
-                ' Die Datei wird freigegeben, und die nächste beginnt wieder bei Byte 0.
-                Try
-                    fos_cfsetups.Close()
-                Catch ex1 As Exception
-                End Try
-                curBytes = 0
+                Datei_freigeben(fos_cfsetups)
             End Try
 
             If [resume] And Not gvDownload_cfsetups_canceled Then

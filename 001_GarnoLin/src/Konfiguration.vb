@@ -395,12 +395,7 @@ Partial Public Class Konfig
                         gvfs.WriteLine(Now & "   doWork: Abbruch Download =" & ex.Message)
                         gvfs.Close()
                         gvDownloadErrorCounter += 1
-                        ' Die Datei wird freigegeben, und die nächste beginnt wieder bei Byte 0.
-                        Try
-                            fos.Close()
-                        Catch ex1 As Exception
-                        End Try
-                        curBytes = 0
+                        Datei_freigeben(fos)
 
                     End Try
 
@@ -420,6 +415,18 @@ Partial Public Class Konfig
         worker.CancelAsync()
         worker.Dispose()
 
+    End Sub
+
+    ''' <summary>
+    ''' Nach einem Fehler mitten in einer Datei: die Datei wird freigegeben, und die nächste beginnt
+    ''' wieder bei Byte 0.
+    ''' </summary>
+    Private Sub Datei_freigeben(datei As IO.FileStream)
+        Try
+            datei.Close()
+        Catch ex As Exception
+        End Try
+        curBytes = 0
     End Sub
 
     Private Sub workerDisposing(sender As Object, e As EventArgs) Handles worker.Disposed
