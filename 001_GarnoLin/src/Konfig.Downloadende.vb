@@ -14,7 +14,7 @@ Imports Windows7.DesktopIntegration.WindowsForms
 Partial Public Class Konfig
     Inherits System.Windows.Forms.Form
 
-    Private Sub backgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.EventArgs) Handles worker.RunWorkerCompleted
+    Private Sub worker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.EventArgs) Handles worker.RunWorkerCompleted
         Dim z As Integer
         timer.Stop()
         url = ""
@@ -88,18 +88,18 @@ Partial Public Class Konfig
         Dim p As New System.Diagnostics.ProcessStartInfo()
         p.FileName = Application.StartupPath & "\SumatraPDF.exe"
         If gvDo_Selfupdate = False And gvDownload_canceled = False And gvDownloadErrorCounter = 0 Then
-            Dim werwolf As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
-            werwolf = My.Computer.FileSystem.GetFiles(gvDL_Verz, FileIO.SearchOption.SearchAllSubDirectories, "*Anschreiben*.pdf")
-            If werwolf.Count = 0 Then 'Kein Anschreiben vorhanden
+            Dim Anschreiben_Dateien As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
+            Anschreiben_Dateien = My.Computer.FileSystem.GetFiles(gvDL_Verz, FileIO.SearchOption.SearchAllSubDirectories, "*Anschreiben*.pdf")
+            If Anschreiben_Dateien.Count = 0 Then 'Kein Anschreiben vorhanden
                 MessageBox.Show("Alle Updates sind heruntergeladen.", "Updates heruntergeladen", MessageBoxButtons.OK, MessageBoxIcon.Information)
-            ElseIf werwolf.Count = 1 Then 'Ein Anschreiben vorhanden
+            ElseIf Anschreiben_Dateien.Count = 1 Then 'Ein Anschreiben vorhanden
                 If gvDonwloadOnlyAnschreiben = False Then MessageBox.Show("Alle Updates sind heruntergeladen." & vbCr & "Es wird nun das Anschreiben (PDF-Datei) geöffnet." & vbCr & vbCr & "Bitte lesen Sie dieses aufmerksam durch, bevor Sie die Updates installieren!", "Updates heruntergeladen", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 For Each file As String In My.Computer.FileSystem.GetFiles(gvDL_Verz, FileIO.SearchOption.SearchAllSubDirectories, "*Anschreiben*.pdf")
                     p.Arguments = """" & file & """"
                     System.Diagnostics.Process.Start(p)
                     Pause(2)
                 Next
-            ElseIf werwolf.Count > 1 Then 'Mehrere Anschreiben vorhanden
+            ElseIf Anschreiben_Dateien.Count > 1 Then 'Mehrere Anschreiben vorhanden
                 If gvDonwloadOnlyAnschreiben = False Then MessageBox.Show("Alle Updates sind heruntergeladen." & vbCr & "Es werden nun die Anschreiben (PDF-Datei) geöffnet." & vbCr & vbCr & "Bitte lesen Sie diese aufmerksam durch, bevor Sie die Updates installieren!", "Updates heruntergeladen", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 For Each file As String In My.Computer.FileSystem.GetFiles(gvDL_Verz, FileIO.SearchOption.SearchAllSubDirectories, "*Anschreiben*.pdf")
                     p.Arguments = """" & file & """"

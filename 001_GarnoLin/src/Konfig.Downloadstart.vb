@@ -397,7 +397,7 @@ Partial Public Class Konfig
     ''' <summary>
     ''' Each tick of the auto-check timer runs a normal update check.
     ''' </summary>
-    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer_auto_check.Tick
+    Private Sub Timer_auto_check_Tick(sender As Object, e As EventArgs) Handles Timer_auto_check.Tick
         cmd_check_Click_1(sender, e)
     End Sub
 

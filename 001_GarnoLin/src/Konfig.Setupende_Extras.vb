@@ -46,10 +46,10 @@ Partial Public Class Konfig
         For i = 0 To DGV_Installed.Rows.Count - 1
 
             'Check-Link wieder auf blau setzen...
-            Dim colcheign As DataGridViewLinkColumn = DirectCast(Me.DGV_Installed.Columns("Check"), DataGridViewLinkColumn)
-            colcheign.LinkColor = Color.Blue
-            colcheign.VisitedLinkColor = Color.Blue
-            colcheign.ActiveLinkColor = Color.Blue
+            Dim colcheck As DataGridViewLinkColumn = DirectCast(Me.DGV_Installed.Columns("Check"), DataGridViewLinkColumn)
+            colcheck.LinkColor = Color.Blue
+            colcheck.VisitedLinkColor = Color.Blue
+            colcheck.ActiveLinkColor = Color.Blue
 
             'Open-Folder wieder auf blau setzen...
             Dim colopen As DataGridViewLinkColumn = DirectCast(Me.DGV_Installed.Columns("open_folder"), DataGridViewLinkColumn)
@@ -202,7 +202,7 @@ Partial Public Class Konfig
         End If
     End Sub
 
-    Private Sub LinksDerUpdatesErstellenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles LinksDerUpdatesAnzeigenToolStripMenuItem.Click
+    Private Sub LinksDerUpdatesAnzeigenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles LinksDerUpdatesAnzeigenToolStripMenuItem.Click
         Try
             If IO.Directory.Exists(gvDL_Verz) = False Then
                 GarnoLin.Ordner_erstellen(gvDL_Verz)
