@@ -119,7 +119,7 @@ namespace QuaroZo.Commons.Config {
                     this.m_lines.Add(string.Empty);
                     return;
                 }
-                int temp = -1;
+                int commentedKeyLine = -1;
                 StringComparison comparison = (caseSensitive) ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase;
                 // Looks for a commented-out copy of the key in this section. A copy with the same
                 // value is uncommented in place. For any other value, the last such copy is
@@ -141,14 +141,14 @@ namespace QuaroZo.Commons.Config {
                                     this.m_lines[i] = lineWithoutComment;
                                     return;
                                 }
-                                temp = i;
+                                commentedKeyLine = i;
                             }
                         }
                     }
                 }
-                // temp is at least 1 when set, since the scan starts after the section header.
-                if ((temp > 0)) {
-                    this.m_lines.Insert((temp + 1), key + ("=" + value));
+                // commentedKeyLine is at least 1 when set, since the scan starts after the section header.
+                if ((commentedKeyLine > 0)) {
+                    this.m_lines.Insert((commentedKeyLine + 1), key + ("=" + value));
                     return;
                 }
                 // With no commented copy, the entry becomes the first line under the header.
