@@ -137,7 +137,7 @@ namespace QuaroZo.Commons.Config {
                             string[] parts = lineWithoutComment.Split('=');
                             if (((parts.Length >= 2) 
                                         && parts[0].Equals(key, comparison))) {
-                                if (parts[1].Equals(value, global::System.StringComparison.Ordinal)) {
+                                if (parts[1].Equals(value, StringComparison.Ordinal)) {
                                     this.m_lines[i] = lineWithoutComment;
                                     return;
                                 }
