@@ -105,7 +105,7 @@ namespace QuaroZo.Commons
           if (tmpHex[i] >= 0 && tmpHex[i] <= 9)
             result[i] = (char)(0x30 + tmpHex[i]);
           else
-            result[i] = (char)(0x41 + (int)tmpHex[i] - 10);
+            result[i] = (char)(0x41 + tmpHex[i] - 10);
         }
       }
       catch (Exception error)
