@@ -70,10 +70,10 @@ namespace QuaroZo.Commons
         public override int GetHashCode()
         {
             // Same run-time binding as in Equals, so T is the concrete derived type.
-            dynamic castedOther = Convert.ChangeType(this, this.GetType());
+            dynamic castedThis = Convert.ChangeType(this, this.GetType());
 
-            var propNames = this.RetrievePropertyNames(castedOther);
-            var props = this.RetrievePropertyAccessors(castedOther, propNames);
+            var propNames = this.RetrievePropertyNames(castedThis);
+            var props = this.RetrievePropertyAccessors(castedThis, propNames);
             int result = 0;
             for (int i = 0; i < props.Count; i++)
             {
@@ -98,10 +98,10 @@ namespace QuaroZo.Commons
 
             char separator = '\t';
 
-            dynamic castedOther = Convert.ChangeType(this, this.GetType());
+            dynamic castedThis = Convert.ChangeType(this, this.GetType());
 
-            var propNames = this.RetrievePropertyNames(castedOther);
-            var props = this.RetrievePropertyAccessors(castedOther, propNames);
+            var propNames = this.RetrievePropertyNames(castedThis);
+            var props = this.RetrievePropertyAccessors(castedThis, propNames);
 
             for (int i = 0; i < props.Count; i++)
             {
