@@ -264,8 +264,8 @@ Partial Public Class Konfig
             ToolStripProgressBar.SetTaskbarProgress()
         Catch ex As Exception
         End Try
-        ToolStrip_lbl_download.Text = FormatNumber(CDbl(curBytes / 1048576), 1) & " / " & FormatNumber(CDbl(totBytes / 1048576), 1) & " MB  @ " & speed & " KB/s"
-        icon_app_tray.Text = "Download " & gvakt_DL_IconTray & ": " & FormatNumber(CDbl((curBytes / 1024) / (totBytes / 1024) * 100), 0) & " %"
+        ToolStrip_lbl_download.Text = FormatNumber(curBytes / 1048576, 1) & " / " & FormatNumber(totBytes / 1048576, 1) & " MB  @ " & speed & " KB/s"
+        icon_app_tray.Text = "Download " & gvakt_DL_IconTray & ": " & FormatNumber((curBytes / 1024) / (totBytes / 1024) * 100, 0) & " %"
         Return Nothing
     End Function
 

@@ -180,9 +180,9 @@ Partial Public Class Konfig
         If gvUseSSL = True Then
             ' Tell the server the download starts before the worker runs; the reply is not used.
             ' The time parts are not zero-padded, so 09:05:03 is sent as 9:5:3.
-            Dim Result As String = Datenbankzugriff.MySQL_Zugriff("https://download.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Programm" & "&status=" & "Start" & "&dltime=" & Now.Year & "-" & Now.Month & "-" & Now.Day & " " & Now.Hour & ":" & Now.Minute & ":" & Now.Second)
+            Datenbankzugriff.MySQL_Zugriff("https://download.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Programm" & "&status=" & "Start" & "&dltime=" & Now.Year & "-" & Now.Month & "-" & Now.Day & " " & Now.Hour & ":" & Now.Minute & ":" & Now.Second)
         Else
-            Dim Result As String = Datenbankzugriff.MySQL_Zugriff("http://download.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Programm" & "&status=" & "Start" & "&dltime=" & Now.Year & "-" & Now.Month & "-" & Now.Day & " " & Now.Hour & ":" & Now.Minute & ":" & Now.Second)
+            Datenbankzugriff.MySQL_Zugriff("http://download.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Programm" & "&status=" & "Start" & "&dltime=" & Now.Year & "-" & Now.Month & "-" & Now.Day & " " & Now.Hour & ":" & Now.Minute & ":" & Now.Second)
         End If
         worker.WorkerSupportsCancellation = True
         worker.RunWorkerAsync()
@@ -243,9 +243,9 @@ Partial Public Class Konfig
         Next
         If gvUseSSL = True Then
             ' Same start notice as for program updates, but with updateart=Setups.
-            Dim Result As String = Datenbankzugriff.MySQL_Zugriff("https://download.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Setups" & "&status=" & "Start" & "&dltime=" & Now.Year & "-" & Now.Month & "-" & Now.Day & " " & Now.Hour & ":" & Now.Minute & ":" & Now.Second)
+            Datenbankzugriff.MySQL_Zugriff("https://download.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Setups" & "&status=" & "Start" & "&dltime=" & Now.Year & "-" & Now.Month & "-" & Now.Day & " " & Now.Hour & ":" & Now.Minute & ":" & Now.Second)
         Else
-            Dim Result As String = Datenbankzugriff.MySQL_Zugriff("http://download.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Setups" & "&status=" & "Start" & "&dltime=" & Now.Year & "-" & Now.Month & "-" & Now.Day & " " & Now.Hour & ":" & Now.Minute & ":" & Now.Second)
+            Datenbankzugriff.MySQL_Zugriff("http://download.example/Insert_Delete_DownloadDate_Updates.php", "POST", "praxisid=" & gvPraxis_ID & "&praxis=" & UmlauteErsetzen(gvPraxis) & "&ort=" & UmlauteErsetzen(gvOrt) & "&updateart=Setups" & "&status=" & "Start" & "&dltime=" & Now.Year & "-" & Now.Month & "-" & Now.Day & " " & Now.Hour & ":" & Now.Minute & ":" & Now.Second)
         End If
         worker_cfsetups.WorkerSupportsCancellation = True
         worker_cfsetups.RunWorkerAsync()

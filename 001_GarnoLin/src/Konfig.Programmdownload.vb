@@ -240,16 +240,12 @@ Partial Public Class Konfig
 
                         Exit Do
                     End Try
-                    Dim gvSize_Download_DZ As Double
-                    gvSize_Download_DZ = response.ContentLength / 1024 / 1024
-                    gvSize_Download = CInt(gvSize_Download_DZ)
+                    gvSize_Download = CInt(response.ContentLength / 1024 / 1024)
 
                     gvFreeSpace = DriveSpace.gvGetFreeSpace(Module1.gvCFServerroot)
 
                     If IO.File.Exists(Module1.gvview(gvDV_Row_Index)("File")) = True Then
-                        Dim gvSize_ExistingFile_DZ As Double
-                        gvSize_ExistingFile_DZ = My.Computer.FileSystem.GetFileInfo(Module1.gvview(gvDV_Row_Index)("File")).Length / 1024 / 1024
-                        gvSize_ExistingFile = CInt(gvSize_ExistingFile_DZ)
+                        gvSize_ExistingFile = CInt(My.Computer.FileSystem.GetFileInfo(Module1.gvview(gvDV_Row_Index)("File")).Length / 1024 / 1024)
                     Else
                         gvSize_ExistingFile = 0
                     End If

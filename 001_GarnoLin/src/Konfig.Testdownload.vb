@@ -21,7 +21,6 @@ Partial Public Class Konfig
                 Dim TEMP As String = Environ("TEMP") 'Temp-Ordner finden
                 Dim parts() As String = Split(CType(ans, String), "/")
                 newFilePath = TEMP.TrimEnd("\"c) + "\" + parts(parts.Length - 1)
-                Dim strTempOhneTemp As String = Replace(CType(newFilePath, String), TEMP + "\", "", 1, -1, CompareMethod.Text)
 
 
                 ServicePointManager.ServerCertificateValidationCallback =
@@ -80,7 +79,7 @@ Partial Public Class Konfig
                     If (timer.ElapsedMilliseconds >= 1000) Then
                         speed = 0
 
-                        speed = FormatNumber(CType(loaded, Double) / CType(1024, Double), 2) 'Must be loaded because at this point in the neverending while cycle this ditchy loaded variable has been set to 0
+                        speed = FormatNumber(loaded / 1024, 2) 'Must be loaded because at this point in the neverending while cycle this ditchy loaded variable has been set to 0
                         loaded = 0
 
                         timer.Reset()
