@@ -253,7 +253,7 @@ Partial Module Module1
             If nRetVal <> 0 Then
                 Return "Netzlaufwerk von CFServerRoot kann nicht verifiziert werden"
             Else
-                Return aLocalPath.Replace(aDriveLetter, CStr(aUncShare.ToString))
+                Return aLocalPath.Replace(aDriveLetter, aUncShare.ToString)
             End If
         End If
 
@@ -262,17 +262,17 @@ Partial Module Module1
     Function Check_Postgres() As Boolean
 
         If gvEX_installed Then
-            Dim localUser As String
+            Dim localPort As String
             Dim lozenzstring As String()
             Dim localCF_Server As String
 
             Try
                 lozenzstring = QuaroZo.Commons.Cryptography.Decrypt(IO.File.ReadAllBytes(gvCFDataRoot & "\" & gvEXDataPath & "\Daten\" & gvExpressDB & ".con")).Split(";")
                 localCF_Server = lozenzstring(0).Split("=")(1)
-                localUser = lozenzstring(1).Split("=")(1)
+                localPort = lozenzstring(1).Split("=")(1)
 
                 Konfig.Postgreserver.Text = localCF_Server
-                gvPostgresPort = localUser
+                gvPostgresPort = localPort
                 gvfs = File.AppendText(gvLogDateiname)
                 gvfs.WriteLine(Now & "   Check_Postgres: Postgres-Server aus " & gvExpressDB & ".con ermittelt = " & localCF_Server)
                 gvfs.WriteLine(Now & "   Check_Postgres: Postgres-Port aus " & gvExpressDB & ".con ermittelt = " & gvPostgresPort)

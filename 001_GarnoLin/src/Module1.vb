@@ -218,11 +218,11 @@ Partial Module Module1
         Dim OCQ As New ManagementObjectSearcher("root\CIMV2", _
                                                 "SELECT * FROM Win32_OperatingSystem")
 
-        For Each ManagementObject As ManagementObject In OCQ.Get()
+        For Each moInfo As ManagementObject In OCQ.Get()
 
             ' Only one operating system instance is expected. If several are returned, the last
             ' one wins. If none are returned, the result stays Nothing.
-            CheckOS = CStr(ManagementObject("Caption"))
+            CheckOS = CStr(moInfo("Caption"))
 
         Next
 
@@ -433,7 +433,7 @@ Partial Module Module1
 
             gvDV_installed = False
             ' Skips the kernel lookup, because nothing is known to be installed.
-            GoTo L0
+            GoTo Ende
         End If
 
         ' Prüfe, ob dvkernel-Version verfügbar ist...
@@ -459,7 +459,7 @@ Partial Module Module1
 
         End If
 
-L0:
+Ende:
     End Function
 
 End Module
