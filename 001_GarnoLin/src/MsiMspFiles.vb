@@ -101,7 +101,7 @@ Module MsiMspFiles
             ElseIf UCase(Path.GetExtension(pFile)) = ".MSP" Then    'MSP FILE
                 'Microsoft Windows Installer MSP file
                 query = "SELECT `Sequence` FROM `MsiPatchSequence`"
-                intqueryFlag = CInt(CStr(0) & CStr(MSIDBOPEN_PATCHFILE))
+                intqueryFlag = MSIDBOPEN_PATCHFILE
                 'Something wrong with file type
             Else
                 Return "Falsche Datei"
@@ -109,8 +109,7 @@ Module MsiMspFiles
 
 
             'Open the database for reading.
-            Dim intptr As IntPtr = New IntPtr(intqueryFlag)
-            WINCODE = MsiOpenDatabase(pFile, intptr, hDb)
+            WINCODE = MsiOpenDatabase(pFile, New IntPtr(intqueryFlag), hDb)
             If WINCODE <> WINDOWS_MESSAGE_CODES.ERROR_SUCCESS Then
                 Return "Fehler bei MsiOpenDatabase: " & WINCODE.ToString()
             End If
