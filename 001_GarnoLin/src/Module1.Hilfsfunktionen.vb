@@ -263,13 +263,13 @@ Partial Module Module1
 
         If gvEX_installed Then
             Dim localPort As String
-            Dim lozenzstring As String()
+            Dim conWerte As String()
             Dim localCF_Server As String
 
             Try
-                lozenzstring = QuaroZo.Commons.Cryptography.Decrypt(IO.File.ReadAllBytes(gvCFDataRoot & "\" & gvEXDataPath & "\Daten\" & gvExpressDB & ".con")).Split(";")
-                localCF_Server = lozenzstring(0).Split("=")(1)
-                localPort = lozenzstring(1).Split("=")(1)
+                conWerte = QuaroZo.Commons.Cryptography.Decrypt(IO.File.ReadAllBytes(gvCFDataRoot & "\" & gvEXDataPath & "\Daten\" & gvExpressDB & ".con")).Split(";")
+                localCF_Server = conWerte(0).Split("=")(1)
+                localPort = conWerte(1).Split("=")(1)
 
                 Konfig.Postgreserver.Text = localCF_Server
                 gvPostgresPort = localPort
