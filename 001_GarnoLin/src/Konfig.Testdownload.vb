@@ -34,21 +34,21 @@ Partial Public Class Konfig
                 request.Timeout = 60000
                 request.Proxy = Nothing
                 request.AddRange(CInt(curBytes))
-                Dim dse As HttpWebResponse = CType(request.GetResponse, HttpWebResponse)
+                Dim response As HttpWebResponse = CType(request.GetResponse, HttpWebResponse)
 
 
-                If dse.StatusCode <> HttpStatusCode.PartialContent Then
+                If response.StatusCode <> HttpStatusCode.PartialContent Then
                     curBytes = 0
                 End If
 
-                bis = dse.GetResponseStream()
+                bis = response.GetResponseStream()
 
 
                 If curBytes > 0 Then
                     fos = New FileStream(newFilePath, FileMode.Append, FileAccess.Write) 'If the user select to keep his broken downloads and he downloads it again this will put the content at the end of the file because the total bytes are a part in his storage too
-                    totBytes = dse.ContentLength + curBytes 'Add total length to total bytes
+                    totBytes = response.ContentLength + curBytes 'Add total length to total bytes
                 Else
-                    totBytes = dse.ContentLength  'Get total length of the file without adding the total bytes
+                    totBytes = response.ContentLength  'Get total length of the file without adding the total bytes
                     fos = New FileStream(newFilePath, FileMode.Create, FileAccess.Write) 'Open a stream to save the incoming bytes at the start of the file
                 End If
                 timer.Start()
