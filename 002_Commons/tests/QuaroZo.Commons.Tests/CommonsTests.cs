@@ -73,6 +73,7 @@ namespace QuaroZo.Commons.Tests
     public void CFStandardReportWritesAndPushesAReportLine()
     {
       string dir = Path.Combine(Path.GetTempPath(), "QuaroZoTests", Guid.NewGuid().ToString("N"));
+      Directory.CreateDirectory(dir);
       Environment.SetEnvironmentVariable("CFTLSBOX_DIR", dir);
       CFStandardReport.Write(CFStandardReport.ReportLevel.ERROR, "Tests", "Fehlgeschlagen");
       Assert.Equal(CFStandardReport.ReportLevel.INFO, CFStandardReport.GetModuleLogLevel("Tests"));
